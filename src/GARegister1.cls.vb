@@ -490,7 +490,7 @@ Public Class GARegister1
   '  ISAFObject_Field
   '
   '------------------------------------------------------------------------------------
-  Private Default _
+  Private _
       Property ISAFObject_Field(ByVal pIndex As String) _
           As Object _
           Implements ISAFObject.Field

@@ -16,7 +16,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
       ' The inner object's own error text is copied so that AttributeError on this object returns
       ' it.
       If Not mData.IsValid Then
-        mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.AttributeError)
+        mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
         Return False
       End If
       ' With no current record there is nothing to check, so the object counts as valid.
@@ -26,7 +26,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
       ' OrElse keeps the "" comparison from running on a DBNull Code. The message joins two
       ' translated strings: the field name followed by the must-have-a-value text.
       If IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then
-        mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.Slovak, SAFLanguageEnum.English) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.Slovak, SAFLanguageEnum.English)
+        mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
         Return False
       End If
       myIsValid = True
@@ -70,11 +70,11 @@ Imports Mellaria.SAF.SAFParamsTypeLib
       Integer.TryParse(CStr(params.ParamsValue("TargetID")), targetID)
       ' SAFType is used here as the table name, so renaming it changes this SQL as well as the log
       ' keys.
-      iObj = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & targetID, "", "", "", SAFRecordSetType.Snapshot)
+      iObj = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & targetID, "", "", "", SAFRecordSetType.srtReadOnly)
       If Not iObj.EOF Then
         ' The log stores the raw TargetID parameter and the target's current Code. If no row is
         ' found, nothing is logged.
-        mSAFConnect.WriteLog(LogActionEnum.ModifyObject, SAFType, params.ParamsValue("TargetID"), SAFType & " Aggregated/Updated", iObj.Field("Code"), 0)
+        mSAFConnect.WriteLog(LogActionEnum.sloUpdate, SAFType, params.ParamsValue("TargetID"), SAFType & " Aggregated/Updated", iObj.Field("Code"), 0)
       End If
       iObj = Nothing
     End If
@@ -115,90 +115,90 @@ Imports Mellaria.SAF.SAFParamsTypeLib
     fld = fields.newField
     With fld
       .Name = "ID"
-      .FType = SAFDataType.SAFINTF
-      .Attributes(ISAFFieldAttributeEnum.AttributeIsLinkField) = True
-      .Attributes(ISAFFieldAttributeEnum.AttributeKeyField) = True
-      .IndexType = IndexTypeEnum.PrimaryIN
+      .FType = SAFDataType.sdtInteger
+      .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+      .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+      .IndexType = IndexTypeEnum.indUnique
     End With
     fields.Add(fld)
 
     fld = fields.newField
     With fld
       .Name = "SYS_FLAGS"
-      .FType = SAFDataType.SAFINT4F
-      .Attributes(ISAFFieldAttributeEnum.AttributeKeyField) = True
+      .FType = SAFDataType.sdtText
+      .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
     End With
     fields.Add(fld)
 
     fld = fields.newField
     With fld
       .Name = "RECORD_STATE"
-      .FType = SAFDataType.SAFSTRINGF
+      .FType = SAFDataType.sdtVarChar
       .Size = 1
-      .Attributes(ISAFFieldAttributeEnum.AttributeSystemReg) = True
+      .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
     End With
     fields.Add(fld)
 
     fld = fields.newField
     With fld
       .Name = "TS"
-      .FType = SAFDataType.SAFDATEF
-      .Attributes(ISAFFieldAttributeEnum.AttributeKeyField) = True
+      .FType = SAFDataType.sdtTimeStamp
+      .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
     End With
     fields.Add(fld)
 
     fld = fields.newField
     With fld
       .Name = "NAME"
-      .FType = SAFDataType.SAFSTRINGF
+      .FType = SAFDataType.sdtVarChar
       .Size = 127
-      .Attributes(ISAFFieldAttributeEnum.AttributeRequired) = True
-      .Attributes(ISAFFieldAttributeEnum.AttributeSystemReg) = True
+      .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+      .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
     End With
     fields.Add(fld)
 
     fld = fields.newField
     With fld
       .Name = "EXPORTCODE"
-      .FType = SAFDataType.SAFSTRINGF
+      .FType = SAFDataType.sdtVarChar
       .Size = 127
-      .Attributes(ISAFFieldAttributeEnum.AttributeRequired) = True
-      .Attributes(ISAFFieldAttributeEnum.AttributeSystemReg) = True
+      .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+      .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
     End With
     fields.Add(fld)
 
     fld = fields.newField
     With fld
       .Name = "DXCODE"
-      .FType = SAFDataType.SAFSTRINGF
+      .FType = SAFDataType.sdtVarChar
       .Size = 127
-      .Attributes(ISAFFieldAttributeEnum.AttributeRequired) = True
-      .Attributes(ISAFFieldAttributeEnum.AttributeSystemReg) = True
+      .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+      .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
       ' DXCODE and CODE carry this index type here and are declared unique under
       ' AttributeSortUserFields. Keep both places in step.
-      .IndexType = IndexTypeEnum.IndexINCLUDEDCS
+      .IndexType = IndexTypeEnum.indDunique
     End With
     fields.Add(fld)
 
     fld = fields.newField
     With fld
       .Name = "CODE"
-      .FType = SAFDataType.SAFSTRINGF
+      .FType = SAFDataType.sdtVarChar
       .Size = 127
-      .Attributes(ISAFFieldAttributeEnum.AttributeRequired) = True
-      .Attributes(ISAFFieldAttributeEnum.AttributeSystemReg) = True
-      .IndexType = IndexTypeEnum.IndexINCLUDEDCS
+      .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+      .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+      .IndexType = IndexTypeEnum.indDunique
     End With
     fields.Add(fld)
 
     fld = fields.newField
     With fld
       .Name = "GAREGISTER2CATREL"
-      .FType = SAFDataType.SAFOBJF
+      .FType = SAFDataType.sdtObject
       ' Child rows of GARegister2CatRel are tied to this record through IDGAREGISTER2 = ID. The
       ' <?> in LinkQuery receives that value.
       .LinkObject = "GAREGISTER2CATREL"
-      .LinkAttributes = LinkAttributeEnum.String1 Or LinkAttributeEnum.MasterLink
+      .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField
       .LinkQuery = "IDGAREGISTER2=<?>"
       With .LinkProperty
         .Name = "IDGAREGISTER2"
@@ -251,8 +251,8 @@ Imports Mellaria.SAF.SAFParamsTypeLib
     sError = CheckUniqueFields(mData)
     If sError <> vbNullString Then
       ISAFObject_CancelUpdate()
-      mData.Attributes(ISAFObjectAttributeEnum.AttributeHasErrors) = False
-      mData.Attributes(ISAFObjectAttributeEnum.AttributeError) = sError
+      mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+      mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = sError
       Return False
     End If
 
@@ -297,7 +297,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
     Return mData.Requery(memberQuery, deep, localQuery)
   End Function
 
-  Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.FindFromFirst) As Boolean Implements ISAFObject.Find
+  Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
       Return mData.Find(vFind, direction)
     End Function
 
@@ -335,7 +335,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         ' "A.B.C" sets field "B.C" on object A.
         If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
           ' Field objects are switched on before mData.Field returns the sub-object.
-          mData.let_Attributes(ISAFObjectAttributeEnum.AttributeFieldObjects, True)
+          mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
           Dim vPos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
           Dim iObj As ISAFObject = mData.Field(Left(pIndex, vPos - 1))
           iObj.Field(Mid(pIndex, vPos + 1)) = value
@@ -398,7 +398,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
     Get
       Dim params As ISAFParams, aDepend(,) As Object
       Select Case index
-        Case ISAFObjectAttributeEnum.AttributeSortUserFields
+        Case ISAFObjectAttributeEnum.saoGroupings
           params = mSAFConnect.Parent.newISAFParams
           ' Clustered and primary index on ID. Each U_ entry defines one unique index with its
           ' columns listed as Field_1, Field_2 and so on.
@@ -410,7 +410,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
           params.ParamsValue("U_GARegister2_CODE", "Field_1") = "CODE"
           Return params
 
-        Case ISAFObjectAttributeEnum.AttributeUserDepend
+        Case ISAFObjectAttributeEnum.saoCrossLinks
           ' BEGIN DEPEND CODE
           'List of 2-dimensional array
           'whose 0 position is a SAFTypeName pointing to
@@ -569,14 +569,14 @@ Imports Mellaria.SAF.SAFParamsTypeLib
           aDepend(49, 2) = True
           Return aDepend
           ' END DEPEND CODE
-        Case ISAFObjectAttributeEnum.AttributeError
+        Case ISAFObjectAttributeEnum.saoErrorDescription
           ' This returns the text set by IsValid, not the inner object's error.
           Return mErrorDescription
-        Case ISAFObjectAttributeEnum.AttributeIsVirtual
+        Case ISAFObjectAttributeEnum.saoModified
           Return False
-        Case ISAFObjectAttributeEnum.AttributeGroup
+        Case ISAFObjectAttributeEnum.saoLocked
           Return False
-        Case ISAFObjectAttributeEnum.AttributeClassId
+        Case ISAFObjectAttributeEnum.saoTransactionID
           Return 3034
         ' Attributes not handled above come from the inner object.
         Case Else

@@ -25,7 +25,7 @@ Public Class GARegister2CatRel
     Private ReadOnly Property ISAFObject_IsValid As Boolean Implements SAFTypeLibNET.ISAFObject.IsValid
         Get
             Dim vRes As Boolean
-            If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.Unbound)) Then
+            If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.saoUnbound)) Then
                 Dim t As String
                 ' The register name comes from SAFType minus its last 6 characters:
                 ' "GARegister2CatRel" (17) becomes "GARegister2" (11). This gives the field names
@@ -46,7 +46,7 @@ Public Class GARegister2CatRel
                 End With
             End If
             vRes = mData.IsValid
-            If Not vRes Then mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.ErrorDescription))
+            If Not vRes Then mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription))
             ' At EOF there is no current record, so this returns True whatever the data object
             ' said. The error description from the line above is still stored.
             If mData.EOF Then Return True
@@ -80,38 +80,38 @@ Public Class GARegister2CatRel
             mField = .newField
             With mField
                 .Name = "ID"
-                .FType = SAFDataType.SAFInteger
-                .Attributes(ISAFFieldAttributeEnum.Onesto) = True
-                .Attributes(ISAFFieldAttributeEnum.Key) = True
-                .IndexType = IndexTypeEnum.SAFIndexPrimary
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(mField)
 
             mField = .newField
             With mField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAFByte
-                .Attributes(ISAFFieldAttributeEnum.Key) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(mField)
 
             mField = .newField
             With mField
                 .Name = "IDGAREGISTER2CAT"
-                .FType = SAFDataType.SAFInteger
-                .Attributes(ISAFFieldAttributeEnum.Key) = True
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
                 ' UpdateCascade is set on both link IDs.
-                .Attributes(ISAFFieldAttributeEnum.UpdateCascade) = True
-                .IndexType = IndexTypeEnum.SAFIndex
+                .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
+                .IndexType = IndexTypeEnum.indSecondary
             End With
             .Add(mField)
 
             mField = .newField
             With mField
                 .Name = "IDGAREGISTER2"
-                .FType = SAFDataType.SAFInteger
-                .Attributes(ISAFFieldAttributeEnum.Key) = True
-                .Attributes(ISAFFieldAttributeEnum.UpdateCascade) = True
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
             End With
             .Add(mField)
 
@@ -119,9 +119,9 @@ Public Class GARegister2CatRel
             mField = .newField
             With mField
                 .Name = "GAREGISTER2CAT"
-                .FType = SAFDataType.SAFLink
+                .FType = SAFDataType.sdtLink
                 .LinkObject = "GAREGISTER2CAT"
-                .LinkAttributes = LinkAttributeEnum.SAFLinkInstance
+                .LinkAttributes = LinkAttributeEnum.safLinkInstance
                 ' The link is resolved by matching the target's ID against the value of the field
                 ' named in LinkProperty.
                 .LinkQuery = "ID=<?>"
@@ -136,9 +136,9 @@ Public Class GARegister2CatRel
             mField = .newField
             With mField
                 .Name = "GAREGISTER2"
-                .FType = SAFDataType.SAFLink
+                .FType = SAFDataType.sdtLink
                 .LinkObject = "GAREGISTER2"
-                .LinkAttributes = LinkAttributeEnum.SAFLinkInstance
+                .LinkAttributes = LinkAttributeEnum.safLinkInstance
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -216,7 +216,7 @@ Public Class GARegister2CatRel
     End Function
 
     Private Function ISAFObject_Find(ByVal vFind As String, _
-                                     Optional ByVal direction As SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindDefault) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+                                     Optional ByVal direction As SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.safFindForward) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -253,7 +253,7 @@ Public Class GARegister2CatRel
             If IsReference(value) AndAlso Not TypeOf (value) Is String Then
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                mData.let_Attributes(ISAFObjectAttributeEnum.ExtendedTypeEnum, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim i As Integer
                 Dim mObj As ISAFObject
                 i = InStr(1, pIndex, ".")
@@ -317,7 +317,7 @@ Public Class GARegister2CatRel
         Get
             Dim mParams As ISAFParams
             Select Case index
-                Case ISAFObjectAttributeEnum.Parameter
+                Case ISAFObjectAttributeEnum.saoGroupings
                     mParams = mSAFConnect.Parent.newISAFParams()
                     ' These are index definitions: clustered on IDGARegister2, primary key on ID,
                     ' and a secondary index on IDGAREGISTER2CAT named
@@ -326,16 +326,16 @@ Public Class GARegister2CatRel
                     ParamsValue(mParams, "Primary") = "ID"
                     ParamsValue(mParams, "I_GARegister2CatRel_IDGAREGISTER2CAT", "Field_1") = "IDGAREGISTER2CAT"
                     Return mParams
-                Case ISAFObjectAttributeEnum.ErrorDescription
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     ' The message comes from the last IsValid call and is never cleared here.
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.Unbound
+                Case ISAFObjectAttributeEnum.saoModified
                     ' This object always reports itself as bound and not searchable, whatever the
                     ' data object holds.
                     Return False
-                Case ISAFObjectAttributeEnum.Searchable
+                Case ISAFObjectAttributeEnum.saoLocked
                     Return False
-                Case ISAFObjectAttributeEnum.ObjectTypeEnum
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     Return CInt(ISAFObjectTypeEnum.SAFObjectTypeGAREGISTER2CATREL)
                 Case Else
                     Return mData.Attributes(index)

@@ -22,12 +22,12 @@ Public Class GARegister3
             ' Checks run in order: the inner object's own error first, then an empty recordset
             ' (valid), then the Code value.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sfValid)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 IsValid = False
             ElseIf mData.EOF() Then
                 IsValid = True
             ElseIf IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then 'Riassegnato al Parent
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.sfUserLanguage, SAFLanguageEnum.sfDefaultLanguage) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.sfUserLanguage, SAFLanguageEnum.sfDefaultLanguage)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                 IsValid = False
             Else
                 IsValid = True
@@ -58,9 +58,9 @@ Public Class GARegister3
             If .GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
                 ' TargetID goes through Val and CInt before it is joined into the SQL, so only an
                 ' integer reaches the query. "12abc" becomes 12 and "abc" becomes 0.
-                aObj = .Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CInt(Val(CStr(ParamsValue(params, "TargetID")))), "", "", "", SAFRecordSetType.sfReadOnly)
+                aObj = .Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CInt(Val(CStr(ParamsValue(params, "TargetID")))), "", "", "", SAFRecordSetType.srtReadOnly)
                 If Not aObj.EOF Then
-                    .WriteLog(LogActionEnum.sfUpdate, ISAFObject_SAFType, ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", aObj.Field("Code"), 0)
+                    .WriteLog(LogActionEnum.sloUpdate, ISAFObject_SAFType, ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", aObj.Field("Code"), 0)
                 End If
                 aObj = Nothing
             End If
@@ -96,88 +96,88 @@ Public Class GARegister3
             fld = .newField
             With fld
                 .Name = "ID"
-                .FType = SAFDataType.sfInteger
-                .Attributes(ISAFFieldAttributeEnum.sfAutoIncrement) = True
-                .Attributes(ISAFFieldAttributeEnum.sfSystemField) = True
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
                 ' ID is the primary key and auto-increments. Update never assigns it.
-                .IndexType = IndexTypeEnum.sfPrimary
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(fld)
             'Flags
             fld = .newField
             With fld
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.sfLong
-                .Attributes(ISAFFieldAttributeEnum.sfSystemField) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(fld)
             'Record State
             fld = .newField
             With fld
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.sfString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.sfNoPhisical) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
             'Time Stamp
             fld = .newField
             With fld
                 .Name = "TS"
-                .FType = SAFDataType.sfDate
-                .Attributes(ISAFFieldAttributeEnum.sfSystemField) = True
+                .FType = SAFDataType.sdtTimeStamp
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(fld)
             'Fields
             fld = .newField
             With fld
                 .Name = "NAME"
-                .FType = SAFDataType.sfString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.sfUnique) = True
-                .Attributes(ISAFFieldAttributeEnum.sfNoPhisical) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
             fld = .newField
             With fld
                 .Name = "EXPORTCODE"
-                .FType = SAFDataType.sfString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.sfUnique) = True
-                .Attributes(ISAFFieldAttributeEnum.sfNoPhisical) = True 'CR 30640
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True 'CR 30640
             End With
             .Add(fld)
             fld = .newField
             With fld
                 .Name = "DXCODE"
-                .FType = SAFDataType.sfString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.sfUnique) = True
-                .Attributes(ISAFFieldAttributeEnum.sfNoPhisical) = True
-                .IndexType = IndexTypeEnum.sfNoCaseSecondary
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(fld)
             fld = .newField
             With fld
                 .Name = "CODE"
-                .FType = SAFDataType.sfString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
                 ' CODE and DXCODE are the only fields that also get unique indexes in
                 ' sfCustomInstantiate. NAME and EXPORTCODE rely only on this field attribute.
-                .Attributes(ISAFFieldAttributeEnum.sfUnique) = True
-                .Attributes(ISAFFieldAttributeEnum.sfNoPhisical) = True
-                .IndexType = IndexTypeEnum.sfNoCaseSecondary
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(fld)
             'Link Fields
             fld = .newField
             With fld
                 .Name = "GAREGISTER3CATREL"
-                .FType = SAFDataType.sfMember
+                .FType = SAFDataType.sdtObject
                 .LinkObject = "GAREGISTER3CATREL"
                 ' The member rows are those whose IDGAREGISTER3 matches this record's ID, as set
                 ' in LinkProperty below.
-                .LinkAttributes = LinkAttributeEnum.sfExcludeNewHeader Or LinkAttributeEnum.sfExcludeNewMember
+                .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField
                 .LinkQuery = "IDGAREGISTER3=<?>"
                 With .LinkProperty
                     .Name = "IDGAREGISTER3"
@@ -228,10 +228,10 @@ Public Class GARegister3
         UniqueCheck = CheckUniqueFields(mData)
         If UniqueCheck <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.sfTransaction) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             ' The clash message is stored on mData. IsValid reads it back from there once mData
             ' reports itself invalid.
-            mData.Attributes(ISAFObjectAttributeEnum.sfValid) = UniqueCheck
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = UniqueCheck
             ISAFObject_Update = False
             Exit Function
         End If
@@ -277,7 +277,7 @@ Public Class GARegister3
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery) 'Field Requery
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.sfFromTop) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction) 'Field Find
     End Function
 
@@ -313,7 +313,7 @@ Public Class GARegister3
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then 'If pIndex is a link field....
                 ' Set before the linked object is touched, so errors on the link field are flagged
                 ' on this object.
-                mData.Attributes(ISAFObjectAttributeEnum.sfErrorsOnLinkFields) = True
+                mData.Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex) = True
                 Dim R As Integer
                 Dim aObj As ISAFObject
                 R = InStr(1, pIndex, ".", CompareMethod.Binary)
@@ -377,7 +377,7 @@ Public Class GARegister3
     Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.sfCustomInstantiate
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim params As ISAFParams
                     params = mSAFConnect.Parent.newISAFParams
                     ' The clustered and primary index is on ID. Unique indexes are declared by
@@ -389,7 +389,7 @@ Public Class GARegister3
                     ParamsValue(params, "U_GARegister3_CODE", "Unique") = True
                     ParamsValue(params, "U_GARegister3_CODE", "Field_1") = "CODE"
                     ISAFObject_Attributes = params
-                Case ISAFObjectAttributeEnum.sfLinkedRefs
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     ' 50 rows by 3 columns: object name, referencing column, flag. A new entry
                     ' needs the first bound raised. Some objects appear twice, once for each
                     ' referencing column.
@@ -445,18 +445,18 @@ Public Class GARegister3
                     linkobj(48, 0) = "WRScheduleRecRow" : linkobj(48, 1) = "IDGAREGISTER3" : linkobj(48, 2) = True
                     linkobj(49, 0) = "WRShiftRow" : linkobj(49, 1) = "IDGAREGISTER3" : linkobj(49, 2) = True 'CR 43201
                     ISAFObject_Attributes = linkobj
-                Case ISAFObjectAttributeEnum.sfValid
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     ' Returns the message left by the last failed IsValid. A later successful
                     ' check does not clear it.
                     ISAFObject_Attributes = mErrorDescription
                     Exit Property
-                Case ISAFObjectAttributeEnum.sfTransactional
+                Case ISAFObjectAttributeEnum.saoModified
                     ' This object is never transactional, whatever mData reports.
                     ISAFObject_Attributes = False
                     Exit Property 'CR 16353
-                Case ISAFObjectAttributeEnum.sfAuditOnCopy
+                Case ISAFObjectAttributeEnum.saoLocked
                     ISAFObject_Attributes = False
-                Case ISAFObjectAttributeEnum.sfSubject
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     ISAFObject_Attributes = 3036
                 Case Else
                     ISAFObject_Attributes = mData.Attributes(index) 'Field default property

@@ -28,7 +28,7 @@ Public Class GARegister3Cat
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             If mData.IsValid = False Then
-                mErrorDescription = mData(ISAFObjectAttributeEnum.ObjectAttributeError)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             ElseIf mData.EOF Then
                 Return True
@@ -52,7 +52,7 @@ Public Class GARegister3Cat
                                                      "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
                                                      "      and A.ID in (select ID" & subType & " from " & subType & "CatRel where ID" & subType & "Cat=" & mData.Field("ID") & ")" & vbCrLf & _
                                                      "group by A.ID" & subType & ", B.Category" & vbCrLf & _
-                                                     "having Count(*)>1", "", "", "", SAFRecordSetType.TypeDynamicSet)
+                                                     "having Count(*)>1", "", "", "", SAFRecordSetType.srtForwardOnly)
                 ' Any row returned means at least one record sits in two categories of one group.
                 If oRes.EOF = False Then
                     mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName") & " " & mSAFConnect.Parent.Translate("Err_CatRel")
@@ -92,16 +92,16 @@ Public Class GARegister3Cat
             fld = .newField
             With fld
                 .Name = "ID"
-                .FType = SAFDataType.dtInteger
+                .FType = SAFDataType.sdtInteger
                 .Attributes(2) = True   'ID
                 .Attributes(3) = True   'Fixed
-                .IndexType = IndexTypeEnum.IndexPrimary
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(fld)
             fld = .newField
             With fld
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.dtLong
+                .FType = SAFDataType.sdtText
                 .Attributes(3) = True   'Fixed
             End With
             .Add(fld)
@@ -109,7 +109,7 @@ Public Class GARegister3Cat
             fld = .newField
             With fld
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.dtString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 1
                 .Attributes(5) = True   'Has Intermediate Values
             End With
@@ -118,7 +118,7 @@ Public Class GARegister3Cat
             fld = .newField
             With fld
                 .Name = "TS"
-                .FType = SAFDataType.dtDate
+                .FType = SAFDataType.sdtTimeStamp
                 .Attributes(3) = True   'Fixed
             End With
             .Add(fld)
@@ -126,7 +126,7 @@ Public Class GARegister3Cat
             fld = .newField
             With fld
                 .Name = "NAME"
-                .FType = SAFDataType.dtString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
                 .Attributes(1) = True   'Required
                 .Attributes(5) = True   'Has Intermediate Values
@@ -136,31 +136,31 @@ Public Class GARegister3Cat
             fld = .newField
             With fld
                 .Name = "DXCODE"
-                .FType = SAFDataType.dtString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
                 .Attributes(1) = True   'Required
                 .Attributes(5) = True   'Has Intermediate Values
                 ' DXCODE and CODE are unique both here and in the cluster index list under
                 ' Attributes. Update also checks them before saving.
-                .IndexType = IndexTypeEnum.IndexUnique
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "CODE"
-                .FType = SAFDataType.dtString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
                 .Attributes(1) = True   'Required
                 .Attributes(5) = True   'Has Intermediate Values
-                .IndexType = IndexTypeEnum.IndexUnique
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "CATEGORY"
-                .FType = SAFDataType.dtString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
                 .Attributes(1) = True   'Required
                 .Attributes(5) = True   'Has Intermediate Values
@@ -171,11 +171,11 @@ Public Class GARegister3Cat
             fld = .newField
             With fld
                 .Name = "GAREGISTER3CATREL"
-                .FType = SAFDataType.dtArray
+                .FType = SAFDataType.sdtObject
                 .LinkObject = "GAREGISTER3CATREL"
                 ' The child list belongs to this category: child records depend on it and are
                 ' removed along with it.
-                .LinkAttributes = LinkAttributeEnum.laDependent + LinkAttributeEnum.laCascade + LinkAttributeEnum.laComposition
+                .LinkAttributes = LinkAttributeEnum.safLinkToMember + LinkAttributeEnum.safLinkedField + LinkAttributeEnum.safLinkCascade
                 ' The child column IDGAREGISTER3CAT is filled from this record's ID.
                 .LinkQuery = "IDGAREGISTER3CAT=<?>"
                 With fld.LinkProperty
@@ -226,8 +226,8 @@ Public Class GARegister3Cat
             ' On a duplicate, the edit is cancelled and the dirty mark is cleared. The message is
             ' stored on the inner object, and nothing is written.
             ISAFObject_CancelUpdate()
-            mData(ISAFObjectAttributeEnum.ObjectAttributeIsDirty) = False
-            mData(ISAFObjectAttributeEnum.ObjectAttributeError) = result
+            mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = result
             Return False
         End If
         b = mData.Update
@@ -312,7 +312,7 @@ Public Class GARegister3Cat
                 ' before the first dot. The rest of the name, which may contain more dots, is the
                 ' field name on that object.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.let_Attributes(ISAFObjectAttributeEnum.ObjectAttributeIdentifier, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                     Dim pos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim o As ISAFObject = mData.Field(Left(pIndex, pos - 1))
                     o.Field(Mid(pIndex, pos + 1)) = value
@@ -376,7 +376,7 @@ Public Class GARegister3Cat
             Select Case index
                 ' The index definitions here must match the indexes declared in InitFields:
                 ' clustered primary key on ID, plus unique DXCODE and CODE.
-                Case ISAFObjectAttributeEnum.ObjectAttributeClusterProperties
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim params As ISAFParams = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(params, "Clustered") = "ID"
                     SAFServFunctions.ParamsValue(params, "Primary") = "ID"
@@ -385,7 +385,7 @@ Public Class GARegister3Cat
                     SAFServFunctions.ParamsValue(params, "U_GARegister3Cat_CODE", "Unique") = True
                     SAFServFunctions.ParamsValue(params, "U_GARegister3Cat_CODE", "Field_1") = "CODE"
                     Return params
-                Case ISAFObjectAttributeEnum.ObjectAttributeRelObjectProperties
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     ' Bounds 4 and 2 give 5 rows of 3 columns. Each row names an object type and
                     ' the column in it that refers to this category.
                     Dim pars(4, 2) As Object
@@ -406,15 +406,15 @@ Public Class GARegister3Cat
                     pars(4, 2) = False
                     Return pars
                 ' Returns the message set by IsValid, not the inner object's error attribute.
-                Case ISAFObjectAttributeEnum.ObjectAttributeError
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
                 ' This wrapper always reports not dirty and not new, whatever the inner object
                 ' holds.
-                Case ISAFObjectAttributeEnum.ObjectAttributeIsDirty
+                Case ISAFObjectAttributeEnum.saoModified
                     Return False
-                Case ISAFObjectAttributeEnum.ObjectAttributeIsNew
+                Case ISAFObjectAttributeEnum.saoLocked
                     Return False
-                Case ISAFObjectAttributeEnum.ObjectAttributeCurrentVersion
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     Return 3047
                 Case Else
                     Return mData.Attributes(index)

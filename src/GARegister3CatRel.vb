@@ -25,40 +25,40 @@ Public Class GARegister3CatRel
             fld = .newField
             With fld
                 .Name = "ID"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.typeInteger
-                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFldAutoIncrement) = True
-                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFldRequired) = True
-                .IndexType = IndexTypeEnum.IndexPrimary
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.sdtInteger
+                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "SYS_FLAGS"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.typeBinary
-                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFldRequired) = True
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.sdtText
+                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "IDGAREGISTER3CAT"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.typeInteger
-                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFldRequired) = True
-                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFldAutoCreate) = True
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.sdtInteger
+                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
+                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.safUpdateCascade) = True
 
                 ' The secondary index here pairs with the I_GARegister3CatRel_IDGAREGISTER3CAT
                 ' entry returned for isafObjClusters.
-                .IndexType = IndexTypeEnum.IndexSecondary
+                .IndexType = IndexTypeEnum.indSecondary
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "IDGAREGISTER3"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.typeInteger
-                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFldRequired) = True
-                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFldAutoCreate) = True
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.sdtInteger
+                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
+                .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.safUpdateCascade) = True
 
             End With
             .Add(fld)
@@ -66,11 +66,11 @@ Public Class GARegister3CatRel
             fld = .newField
             With fld
                 .Name = "GAREGISTER3CAT"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.typeSAFObject
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.sdtLink
                 ' The LinkProperty pairs the linked object's ID with this row's IDGAREGISTER3CAT
                 ' column, which fills the ID=<?> query.
                 .LinkObject = "GAREGISTER3CAT"
-                .LinkAttributes = Mellaria.SAF.SAFTypeLibNET.LinkAttributeEnum.isafOwnObject
+                .LinkAttributes = Mellaria.SAF.SAFTypeLibNET.LinkAttributeEnum.safLinkInstance
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -82,10 +82,10 @@ Public Class GARegister3CatRel
             fld = .newField
             With fld
                 .Name = "GAREGISTER3"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.typeSAFObject
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.sdtLink
                 ' Same link pattern as GAREGISTER3CAT, keyed on the IDGAREGISTER3 column.
                 .LinkObject = "GAREGISTER3"
-                .LinkAttributes = Mellaria.SAF.SAFTypeLibNET.LinkAttributeEnum.isafOwnObject
+                .LinkAttributes = Mellaria.SAF.SAFTypeLibNET.LinkAttributeEnum.safLinkInstance
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -110,7 +110,7 @@ Public Class GARegister3CatRel
         Get
             ' The category check is skipped while a record is being added. When it fails, it
             ' returns before the engine's own validation runs.
-            If Not mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.isafObjAdding) Then
+            If Not mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoUnbound) Then
                 ' Strips the trailing "CatRel" from SAFType. "GARegister3CatRel" has 17
                 ' characters, and 17 - 6 = 11 gives "GARegister3", so the fields read are
                 ' IDGARegister3 and IDGARegister3Cat.
@@ -132,7 +132,7 @@ Public Class GARegister3CatRel
             If Not IsValid Then
                 ' Keeps the engine's message so that Attributes(isafObjErrorDescription) can
                 ' return it.
-                mErrorDescription = mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.isafObjErrorDescription)
+                mErrorDescription = mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription)
             End If
 
             ' With no current record the property reports True, whatever the engine's validation
@@ -217,7 +217,7 @@ Public Class GARegister3CatRel
         Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Public Function Find(ByVal vFind As String, Optional ByVal direction As Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum = Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum.isafFindNext) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
+    Public Function Find(ByVal vFind As String, Optional ByVal direction As Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum = Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum.safFindForward) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
         Find = mData.Find(vFind, direction)
     End Function
 
@@ -251,7 +251,7 @@ Public Class GARegister3CatRel
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                mData.let_Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.isafObjAutoChangeType, True)
+                mData.let_Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim pos As Integer = InStr(1, pIndex, ".")
                 With CType(mData.Field(Left(pIndex, pos - 1)), Mellaria.SAF.SAFTypeLibNET.ISAFObject)
                     .Field(Mid(pIndex, pos + 1)) = Value
@@ -316,7 +316,7 @@ Public Class GARegister3CatRel
                 ' Describes the physical layout: rows clustered by IDGARegister3, the primary key
                 ' on ID, and one secondary index on IDGAREGISTER3CAT. A new params object is built
                 ' on every call.
-                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.isafObjClusters
+                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoGroupings
                     Dim qParams As Mellaria.SAF.SAFParamsTypeLib.ISAFParams
                     qParams = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(qParams, "Clustered") = "IDGARegister3"
@@ -324,18 +324,18 @@ Public Class GARegister3CatRel
                     SAFServFunctions.ParamsValue(qParams, "I_GARegister3CatRel_IDGAREGISTER3CAT", "Field_1") = "IDGAREGISTER3CAT"
                     Attributes = qParams
 
-                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.isafObjErrorDescription
+                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription
                     Attributes = mErrorDescription
 
                 ' ReadOnly and AutoLink are fixed to False here and are not taken from the engine.
-                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.isafObjReadOnly
+                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoModified
                     Attributes = False
 
-                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.isafObjAutoLink
+                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoLocked
                     Attributes = False
 
                 ' Fixed value for this object, not taken from the engine.
-                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.isafObjLinkAttributes
+                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoTransactionID
                     Attributes = 3007
 
                 Case Else

@@ -25,7 +25,7 @@ Public Class GARegister4
             ' A framework-level failure takes precedence, and its message is copied so that
             ' LastError returns it.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjAttrLastError)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
             ' With no current record there is nothing to check, so the object counts as valid.
@@ -36,8 +36,8 @@ Public Class GARegister4
             ' Code must be neither DBNull nor empty. The message joins the translated field name
             ' and the translated error text, both taken from the English names.
             If IsDBNull(mData.Field("Code")) OrElse (CStr(mData.Field("Code")) = "") Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLangNames, SAFLanguageEnum.SAFLangEnglish) & _
-                                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLangNames, SAFLanguageEnum.SAFLangEnglish)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & _
+                                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                 Return False
             End If
             IsValid = True
@@ -65,9 +65,9 @@ Public Class GARegister4
         If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, 4) = 4 Then
             ' Val then CLng turns TargetID into a whole number. "12abc" gives 12, and a
             ' non-numeric value gives 0, which matches no row.
-            Dim tObj As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CLng(Val(CStr(SAFServFunctions.ParamsValue(params, "TargetID")))), "", "", "", SAFRecordSetType.SAFRSReadOnly)
+            Dim tObj As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CLng(Val(CStr(SAFServFunctions.ParamsValue(params, "TargetID")))), "", "", "", SAFRecordSetType.srtReadOnly)
             If Not tObj.EOF Then
-                mSAFConnect.WriteLog(LogActionEnum.LogActionAudit, Me.SAFType, SAFServFunctions.ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", tObj.Field("Code"), 0)
+                mSAFConnect.WriteLog(LogActionEnum.sloUpdate, Me.SAFType, SAFServFunctions.ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", tObj.Field("Code"), 0)
             End If
             tObj = Nothing
         End If
@@ -100,71 +100,71 @@ Public Class GARegister4
             f = .newField()
             With f
                 .Name = "ID"
-                .FType = SAFDataType.SAFInteger
-                .Attributes(ISAFFieldAttributeEnum.SAFFldUpdatable) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFldUnique) = True
-                .IndexType = IndexTypeEnum.SAFIndUnique
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(f)
 
             f = .newField()
             With f
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAFLong
-                .Attributes(ISAFFieldAttributeEnum.SAFFldUnique) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(f)
             f = .newField()
             With f
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.SAFText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.SAFFldSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(f)
             f = .newField()
             With f
                 .Name = "TS"
-                .FType = SAFDataType.SAFDbTimeStamp
-                .Attributes(ISAFFieldAttributeEnum.SAFFldUnique) = True
+                .FType = SAFDataType.sdtTimeStamp
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(f)
             f = .newField()
             With f
                 .Name = "NAME"
-                .FType = SAFDataType.SAFText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFldSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(f)
             f = .newField()
             With f
                 .Name = "EXPORTCODE"
-                .FType = SAFDataType.SAFText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFldSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(f)
             f = .newField()
             With f
                 .Name = "DXCODE"
-                .FType = SAFDataType.SAFText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFldSystem) = True
-                .IndexType = IndexTypeEnum.SAFIndPrimary
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(f)
             f = .newField()
             With f
                 .Name = "CODE"
-                .FType = SAFDataType.SAFText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFldSystem) = True
-                .IndexType = IndexTypeEnum.SAFIndPrimary
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(f)
             ' Child rows of GAREGISTER4CATREL are the ones whose IDGAREGISTER4 equals this
@@ -172,9 +172,9 @@ Public Class GARegister4
             f = .newField()
             With f
                 .Name = "GAREGISTER4CATREL"
-                .FType = SAFDataType.SAFTable
+                .FType = SAFDataType.sdtObject
                 .LinkObject = "GAREGISTER4CATREL"
-                .LinkAttributes = LinkAttributeEnum.SAFLinkMandatory + LinkAttributeEnum.SAFLinkPrivate
+                .LinkAttributes = LinkAttributeEnum.safLinkToMember + LinkAttributeEnum.safLinkedField
                 .LinkQuery = "IDGAREGISTER4=<?>"
                 With .LinkProperty
                     .Name = "IDGAREGISTER4"
@@ -225,10 +225,10 @@ Public Class GARegister4
         Dim systate As String = SAFServFunctions.CheckUniqueFields(mData)
         If systate <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.SAFObjAttrOmitTS) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             ' This writes the message to mData. Reading SAFObjAttrLastError through this object
             ' returns mErrorDescription instead, which only IsValid sets.
-            mData.Attributes(ISAFObjectAttributeEnum.SAFObjAttrLastError) = systate
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = systate
             ISAFObject_Update = False
         Else
             ISAFObject_Update = mData.Update
@@ -301,7 +301,7 @@ Public Class GARegister4
                 ' marks the relation as forced. The name is split at the first dot only, so
                 ' "A.B.C" passes "B.C" on to A.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjAttrForceRelation, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                     Dim p As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim o As ISAFObject = mData.Field(Left(pIndex, p - 1))
                     o.Field(Mid(pIndex, p + 1)) = Value
@@ -356,7 +356,7 @@ Public Class GARegister4
     Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.SAFObjAttrInitParams
+                Case ISAFObjectAttributeEnum.saoGroupings
                     ' The table is clustered and keyed on ID, with one single-field unique index
                     ' on DXCODE and one on CODE. CheckUniqueFields in Update relies on the CODE
                     ' and DXCODE values being unique.
@@ -368,7 +368,7 @@ Public Class GARegister4
                     SAFServFunctions.ParamsValue(params, "U_GARegister4_CODE", "Unique") = True
                     SAFServFunctions.ParamsValue(params, "U_GARegister4_CODE", "Field_1") = "CODE"
                     ISAFObject_Attributes = params
-                Case ISAFObjectAttributeEnum.SAFObjAttrRelatedObjects
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     ' This is a table of 50 rows by 3 columns: referring object, referring column,
                     ' and a flag. An object with two referring columns gets one row per column.
                     ' Adding a row means raising the bound 49.
@@ -525,13 +525,13 @@ Public Class GARegister4
                     t(49, 2) = True
                     ISAFObject_Attributes = t
                 ' These four attributes are answered here and never read from mData.
-                Case ISAFObjectAttributeEnum.SAFObjAttrLastError
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     ISAFObject_Attributes = mErrorDescription
-                Case ISAFObjectAttributeEnum.SAFObjAttrIsBookmarkData
+                Case ISAFObjectAttributeEnum.saoModified
                     ISAFObject_Attributes = False
-                Case ISAFObjectAttributeEnum.SAFObjAttrTryImportSameData
+                Case ISAFObjectAttributeEnum.saoLocked
                     ISAFObject_Attributes = False
-                Case ISAFObjectAttributeEnum.SAFObjAttrTimeOutExec
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     ISAFObject_Attributes = 3038
                 Case Else
                     ISAFObject_Attributes = mData.Attributes(index)

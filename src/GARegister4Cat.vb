@@ -21,7 +21,7 @@ Public Class GARegister4Cat
             ' The data layer's own check runs first. Its error is copied because this class
             ' answers EXTENDED_ERR_DESC from mErrorDescription, not from mData.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.EXTENDED_ERR_DESC)
+                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
             ' With no current record there is nothing to validate, so it counts as valid.
@@ -29,7 +29,7 @@ Public Class GARegister4Cat
             ' The DBNull test must stay first. OrElse then skips the string comparison, which
             ' cannot convert DBNull.
             If IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFTypeLibNET.SAFLanguageEnum.SAF_LNG_SYSTEM) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFTypeLibNET.SAFLanguageEnum.SAF_LNG_SYSTEM)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFTypeLibNET.SAFLanguageEnum.salUser) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFTypeLibNET.SAFLanguageEnum.salUser)
                 Return False
             End If
             Dim cat As SAFTypeLibNET.ISAFObject
@@ -43,15 +43,15 @@ Public Class GARegister4Cat
                 ' quotes are doubled for the string literal, and the ID is inserted as a number.
                 cat = mSAFConnect.Parent.InitObject( _
                 "select top 1 A.ID" & s & ", B.Category" & vbCrLf & _
-                "from " & s & "CatRel A with (nolock) inner join " & s & "Cat B with (nolock) on A.ID" & s & "Cat=B.ID" & s & "Cat" & vbCrLf & _
+                "from " & s & "CatRel A with (nolock) inner join " & s & "Cat B with (nolock) on A.ID" & s & "Cat=B.ID" & vbCrLf & _
                 "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
                 "      and A.ID in (select ID" & s & " from " & s & "CatRel where ID" & s & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
                 "group by A.ID" & s & ", B.Category" & vbCrLf & _
-                "having Count(*)>1", "", "", "", SAFTypeLibNET.SAFRecordSetType.SAF_ORDERED_FORWARD)
+                "having Count(*)>1", "", "", "", SAFTypeLibNET.SAFRecordSetType.srtForwardOnly)
                 ' Any returned row means some register would belong to two categories of the same
                 ' name.
                 If Not cat.EOF Then
-                    mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFTypeLibNET.SAFLanguageEnum.SAF_LNG_SYSTEM) & " " & mSAFConnect.Parent.Translate("Err_CatRel", SAFTypeLibNET.SAFLanguageEnum.SAF_LNG_SYSTEM)
+                    mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFTypeLibNET.SAFLanguageEnum.salUser) & " " & mSAFConnect.Parent.Translate("Err_CatRel", SAFTypeLibNET.SAFLanguageEnum.salUser)
                     Return False
                 End If
             End If
@@ -86,72 +86,72 @@ Public Class GARegister4Cat
             f = .newField
             With f
                 .Name = "ID"
-                .FType = SAFTypeLibNET.SAFDataType.SAF_LONG
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SYSTEM_FIELD_ATTRIBUTE) = True
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.AUTO_GENERATED_FIELD_ATTRIBUTE) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAF_PRIMARY
+                .FType = SAFTypeLibNET.SAFDataType.sdtInteger
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.indUnique
             End With
             .Add(f)
             f = .newField
             With f
                 .Name = "SYS_FLAGS"
-                .FType = SAFTypeLibNET.SAFDataType.SAF_INTEGER
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.AUTO_GENERATED_FIELD_ATTRIBUTE) = True
+                .FType = SAFTypeLibNET.SAFDataType.sdtText
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(f)
             f = .newField
             With f
                 .Name = "RECORD_STATE"
-                .FType = SAFTypeLibNET.SAFDataType.SAF_STRING
+                .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
                 .Size = 1
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.ENCRYPTED_FIELD_ATTRIBUTE) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(f)
             f = .newField
             With f
                 .Name = "TS"
-                .FType = SAFTypeLibNET.SAFDataType.SAF_DATETIME
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.AUTO_GENERATED_FIELD_ATTRIBUTE) = True
+                .FType = SAFTypeLibNET.SAFDataType.sdtTimeStamp
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(f)
             f = .newField
             With f
                 .Name = "NAME"
-                .FType = SAFTypeLibNET.SAFDataType.SAF_STRING
+                .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.TRANSLATION_FIELD_ATTRIBUTE) = True
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.ENCRYPTED_FIELD_ATTRIBUTE) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(f)
             f = .newField
             With f
                 .Name = "DXCODE"
-                .FType = SAFTypeLibNET.SAFDataType.SAF_STRING
+                .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.TRANSLATION_FIELD_ATTRIBUTE) = True
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.ENCRYPTED_FIELD_ATTRIBUTE) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
                 ' DXCODE and CODE are unique here and in OBJECT_ADVANCED_CACHING_INFO; keep both
                 ' places in step.
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAF_UNIQUE
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.indDunique
             End With
             .Add(f)
             f = .newField
             With f
                 .Name = "CODE"
-                .FType = SAFTypeLibNET.SAFDataType.SAF_STRING
+                .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.TRANSLATION_FIELD_ATTRIBUTE) = True
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.ENCRYPTED_FIELD_ATTRIBUTE) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAF_UNIQUE
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.indDunique
             End With
             .Add(f)
             f = .newField
             With f
                 .Name = "CATEGORY"
-                .FType = SAFTypeLibNET.SAFDataType.SAF_STRING
+                .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.TRANSLATION_FIELD_ATTRIBUTE) = True
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.ENCRYPTED_FIELD_ATTRIBUTE) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(f)
             f = .newField
@@ -159,9 +159,9 @@ Public Class GARegister4Cat
                 ' Relation to the link rows whose IDGAREGISTER4CAT equals this record's ID.
                 ' Deleting a category takes no action on them.
                 .Name = "GAREGISTER4CATREL"
-                .FType = SAFTypeLibNET.SAFDataType.SAF_RELATION
+                .FType = SAFTypeLibNET.SAFDataType.sdtObject
                 .LinkObject = "GAREGISTER4CATREL"
-                .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAF_LAZY_QUERY + SAFTypeLibNET.LinkAttributeEnum.SAF_RELATION_DELETE_NO_ACTION
+                .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.safLinkToMember Or SAFTypeLibNET.LinkAttributeEnum.safLinkedField Or SAFTypeLibNET.LinkAttributeEnum.safLinkCascade
                 .LinkQuery = "IDGAREGISTER4CAT=<?>"
                 With .LinkProperty
                     .Name = "IDGAREGISTER4CAT"
@@ -197,14 +197,14 @@ Public Class GARegister4Cat
         mData.Field("TS") = Now()
         ' Clears flag 256 and keeps the other bits. For example, 260 gives 260 And (260 Xor 256) =
         ' 260 And 4 = 4. A value without the flag, such as 4, gives 4 And 260 = 4.
-        mData.LetField("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
+        mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
         ' Uniqueness is checked before writing. On failure the pending edit is cancelled, and the
         ' error is left on the data layer's EXTENDED_ERR_DESC.
         Dim err As String = ServFunctions.SAFServFunctions.CheckUniqueFields(mData)
         If err <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.OLD_AUTO_GENERATED_FIELDS) = False
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.EXTENDED_ERR_DESC) = err
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoItemBlocked) = False
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription) = err
             Return False
         End If
 
@@ -239,7 +239,7 @@ Public Class GARegister4Cat
     Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements SAFTypeLibNET.ISAFObject.Requery
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAF_FIND_DEFAULT) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.safFindForward) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
     Private Function ISAFObject_ChangeStructure(ByVal newFields As SAFTypeLibNET.ISAFFields) As Boolean Implements SAFTypeLibNET.ISAFObject.ChangeStructure
@@ -275,12 +275,12 @@ Public Class GARegister4Cat
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 ' Tells the data layer to ignore automatic-field handling and attribute changes
                 ' before writing through the related object.
-                mData.LetAttributes(SAFTypeLibNET.ISAFObjectAttributeEnum.AUTO_GENERATED_IGNORE_FIELDS Or SAFTypeLibNET.ISAFObjectAttributeEnum.IGNORE_FIELDS_ATTR_MODIFICATION) = True
+                mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim pos As Integer = InStr(1, pIndex, ".")
                 Dim tmpObj As SAFTypeLibNET.ISAFObject = mData.Field(Left(pIndex, pos - 1))
                 tmpObj.Field(Mid(pIndex, pos + 1)) = value
             Else
-                mData.LetField(pIndex) = value
+                mData.let_Field(pIndex, value)
             End If
         End Set
     End Property
@@ -339,7 +339,7 @@ Public Class GARegister4Cat
             Select Case index
                 ' Index description for the table: ID is the clustered primary key, and DXCODE and
                 ' CODE each have a unique index.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.OBJECT_ADVANCED_CACHING_INFO
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoGroupings
                     myParams = mSAFConnect.Parent.newISAFParams()
                     ServFunctions.SAFServFunctions.ParamsValue(myParams, "Clustered") = "ID"
                     ServFunctions.SAFServFunctions.ParamsValue(myParams, "Primary") = "ID"
@@ -349,7 +349,7 @@ Public Class GARegister4Cat
                     ServFunctions.SAFServFunctions.ParamsValue(myParams, "U_GARegister4Cat_CODE", "Field_1") = "CODE"
 
                     Return myParams
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.OBJECT_DEPENDENCY_INFO
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossLinks
                     ' The bounds are upper limits, giving 5 rows by 3 columns. Each row names a
                     ' dependent table, its column that refers to this table's ID, and a flag.
                     Dim deps(4, 2) As Object
@@ -369,15 +369,15 @@ Public Class GARegister4Cat
                     deps(4, 1) = "IDGAREGISTER4CAT"
                     deps(4, 2) = False
                     Return deps
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.EXTENDED_ERR_DESC
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
                 ' Workspace modification and Execute are reported as not allowed, whatever the
                 ' data layer says.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.ALLOW_WORKSPACE_MODIFY
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoModified
                     Return False
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.ALLOW_EXECUTE
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoLocked
                     Return False
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.OBJECT_NAME_COLUMN
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoTransactionID
                     Return 3043
                 Case Else
                     Return mData.Attributes(index)
@@ -388,7 +388,7 @@ Public Class GARegister4Cat
             If IsReference(value) AndAlso Not (TypeOf value Is String) Then
                 mData.Attributes(index) = value
             Else
-                mData.LetAttributes(index) = value
+                mData.let_Attributes(index, value)
             End If
         End Set
     End Property

@@ -28,7 +28,7 @@ Public Class GARegister5
             ' The inner object's validation comes first, and its error text is copied so that
             ' Attributes(ErrorsDescription) returns it.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttErrorsDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
 
@@ -41,8 +41,8 @@ Public Class GARegister5
             ' translated "must have a value" text.
             If (IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = _
                     "") Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & _
-                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & _
+                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                 Return False
             End If
 
@@ -72,8 +72,8 @@ Public Class GARegister5
             If IsNumeric(ParamsValue(params, "TargetID")) Then targetID = CInt(ParamsValue(params, "TargetID"))
             Dim rs As ISAFObject = mSAFConnect.Parent.InitObject( _
                 "SELECT Code FROM " & SAFType & _
-                " WHERE ID=" & targetID, "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
-            If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, SAFType, ParamsValue(params, "TargetID"), SAFType & " Aggregated/Updated", rs.Field("Code"), 0)
+                " WHERE ID=" & targetID, "", "", "", SAFRecordSetType.srtReadOnly)
+            If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.sloUpdate, SAFType, ParamsValue(params, "TargetID"), SAFType & " Aggregated/Updated", rs.Field("Code"), 0)
             rs = Nothing
         End If
 
@@ -108,77 +108,77 @@ Public Class GARegister5
         field = fields.newField()
         With field
             .Name = "ID"
-            .FType = SAFDataType.SAFNumeric
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttClusteredIndex) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttPrimaryKey) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexUnique
+            .FType = SAFDataType.sdtInteger
+            .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.indUnique
         End With
         fields.Add(field)
 
         field = fields.newField()
         With field
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.SAFNumber
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttPrimaryKey) = True
+            .FType = SAFDataType.sdtText
+            .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
         End With
         fields.Add(field)
 
         field = fields.newField()
         With field
             .Name = "RECORD_STATE"
-            .FType = SAFDataType.SAFString
+            .FType = SAFDataType.sdtVarChar
             .Size = 1
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttUserFlags) = True
+            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         fields.Add(field)
 
         field = fields.newField()
         With field
             .Name = "TS"
-            .FType = SAFDataType.SAFTimeStamp
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttPrimaryKey) = True
+            .FType = SAFDataType.sdtTimeStamp
+            .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
         End With
         fields.Add(field)
 
         field = fields.newField()
         With field
             .Name = "NAME"
-            .FType = SAFDataType.SAFString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttRequired) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttUserFlags) = True
+            .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         fields.Add(field)
 
         field = fields.newField()
         With field
             .Name = "EXPORTCODE"
-            .FType = SAFDataType.SAFString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttRequired) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttUserFlags) = True
+            .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         fields.Add(field)
 
         field = fields.newField()
         With field
             .Name = "DXCODE"
-            .FType = SAFDataType.SAFString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttRequired) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttUserFlags) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexIndex
+            .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.indDunique
         End With
         fields.Add(field)
 
         field = fields.newField()
         With field
             .Name = "CODE"
-            .FType = SAFDataType.SAFString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttRequired) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttUserFlags) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexIndex
+            .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.indDunique
         End With
         fields.Add(field)
 
@@ -188,9 +188,9 @@ Public Class GARegister5
         ' flags.
         With field
             .Name = "GAREGISTER5CATREL"
-            .FType = SAFDataType.SAFFunction
+            .FType = SAFDataType.sdtObject
             .LinkObject = "GAREGISTER5CATREL"
-            .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAFLinkAttOwn + SAFTypeLibNET.LinkAttributeEnum.SAFLinkAttDelayed
+            .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.safLinkToMember + SAFTypeLibNET.LinkAttributeEnum.safLinkedField
             .LinkQuery = "IDGAREGISTER5=<?>"
             With .LinkProperty
                 .Name = "IDGAREGISTER5"
@@ -247,8 +247,8 @@ Public Class GARegister5
         Dim Message As String = CheckUniqueFields(mData)
         If Message <> "" Then
             CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttValidationErrors) = False
-            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttErrorsDescription) = Message
+            mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = Message
             Return False
         End If
 
@@ -330,7 +330,7 @@ Public Class GARegister5
             Else
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                     ' The set attribute is raised before the nested object is fetched and written.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSetAttribute, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                     Dim dot As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim fo As ISAFObject = mData.Field(Left(pIndex, dot - 1))
                     fo.Field(Mid(pIndex, dot + 1)) = Value
@@ -395,7 +395,7 @@ Public Class GARegister5
     Private Property IsolatedAttributeProp(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.SAFObjectGetAuxiliary
+                Case ISAFObjectAttributeEnum.saoGroupings
                     ' Describes the indexes. ID is both the clustered key and the primary key, and
                     ' DXCODE and CODE each get their own unique index. These match the
                     ' duplicate-code rejection in Update.
@@ -412,7 +412,7 @@ Public Class GARegister5
 
 
                     Return aux
-            Case ISAFObjectAttributeEnum.SAFObjectGetConstrains
+            Case ISAFObjectAttributeEnum.saoCrossLinks
                     ' Each row holds a dependent table, its column that refers to this register's
                     ' ID, and a flag. Some tables appear twice because they refer to this register
                     ' through two columns.
@@ -468,12 +468,12 @@ Public Class GARegister5
                         {"WRScheduleRecRow", "IDGAREGISTER5", True}, _
                         {"WRShiftRow", "IDGAREGISTER5", True}}
                         Return settings
-                    Case ISAFObjectAttributeEnum.SAFObjectAttErrorsDescription
+                    Case ISAFObjectAttributeEnum.saoErrorDescription
                         Return mErrorDescription
                     ' Both attributes are always False for this register.
-                    Case ISAFObjectAttributeEnum.SAFObjectAttSQLNoTemp, ISAFObjectAttributeEnum.SAFObjectAttTelebanking
+                    Case ISAFObjectAttributeEnum.saoModified, ISAFObjectAttributeEnum.saoLocked
                         Return False
-                    Case ISAFObjectAttributeEnum.SAFObjectAttKey
+                    Case ISAFObjectAttributeEnum.saoTransactionID
                         ' A fixed key returned for this object type.
                         Return 3040
                 End Select

@@ -26,7 +26,7 @@ Partial Public Class GARegister5Cat
         Get
             ' The engine's own error is copied so that reading soaError on this object reports it.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.soaError)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
 
@@ -45,7 +45,7 @@ Partial Public Class GARegister5Cat
             ' Drops the last three characters of the type name: "GARegister5Cat" gives
             ' "GARegister5". The query then reads GARegister5CatRel and GARegister5Cat and joins
             ' on IDGARegister5 and IDGARegister5Cat.
-            Dim Tbl As String = Left(SAFType, Len(SAFType) - 3)
+            Dim Tbl As String = Left(ISAFObject_SAFType, Len(ISAFObject_SAFType) - 3)
 
             ' A blank or all-space category name skips the duplicate-name check.
             If Trim(mData.Field("Category")) <> "" Then
@@ -59,7 +59,7 @@ Partial Public Class GARegister5Cat
                     "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
                     "      and A.ID in (select ID" & Tbl & " from " & Tbl & "CatRel where ID" & Tbl & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
                     "group by A.ID" & Tbl & ", B.Category" & vbCrLf & _
-                    "having Count(*)>1",, , , SAFRecordSetType.srstForwardOnly)
+                    "having Count(*)>1",, , , SAFRecordSetType.srtForwardOnly)
 
                 ' One such row is enough to reject the entry.
                 If Not mObj.EOF Then
@@ -101,88 +101,88 @@ Partial Public Class GARegister5Cat
             fld = .newField
             With fld
                 .Name = "ID"
-                .FType = SAFDataType.soRef
-                .Attributes(ISAFFieldAttributeEnum.safFldNotAllowIdentAdd) = True
-                .Attributes(ISAFFieldAttributeEnum.safFldNotAllowIdentEwd) = True
-                .IndexType = IndexTypeEnum.soIndexClustered
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.soBin
-                .Attributes(ISAFFieldAttributeEnum.safFldNotAllowIdentEwd) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.soIncStr
+                .FType = SAFDataType.sdtVarChar
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.safFldArchive) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "TS"
-                .FType = SAFDataType.soTS
-                .Attributes(ISAFFieldAttributeEnum.safFldNotAllowIdentEwd) = True
+                .FType = SAFDataType.sdtTimeStamp
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "NAME"
-                .FType = SAFDataType.soIncStr
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.safFldRequired) = True
-                .Attributes(ISAFFieldAttributeEnum.safFldArchive) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "DXCODE"
-                .FType = SAFDataType.soIncStr
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.safFldRequired) = True
-                .Attributes(ISAFFieldAttributeEnum.safFldArchive) = True
-                .IndexType = IndexTypeEnum.soIndexDXCODE
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "CODE"
-                .FType = SAFDataType.soIncStr
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.safFldRequired) = True
-                .Attributes(ISAFFieldAttributeEnum.safFldArchive) = True
-                .IndexType = IndexTypeEnum.soIndexDXCODE
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "CATEGORY"
-                .FType = SAFDataType.soIncStr
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.safFldRequired) = True
-                .Attributes(ISAFFieldAttributeEnum.safFldArchive) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "GAREGISTER5CATREL"
-                .FType = SAFDataType.soObject
+                .FType = SAFDataType.sdtObject
                 .LinkObject = "GAREGISTER5CATREL"
                 ' Child relation rows are tied to this entry through IDGAREGISTER5CAT, matched to
                 ' this object's ID field.
-                .LinkAttributes = LinkAttributeEnum.qlaAutomaticCascade + LinkAttributeEnum.qlaSystem
+                .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField Or LinkAttributeEnum.safLinkCascade
                 .LinkQuery = "IDGAREGISTER5CAT=<?>"
                 With .LinkProperty
                     .Name = "IDGAREGISTER5CAT"
@@ -232,8 +232,8 @@ Partial Public Class GARegister5Cat
             ' caller.
             If mError <> "" Then
                 ISAFObject_CancelUpdate()
-                mData.Attributes(ISAFObjectAttributeEnum.soaEOF) = False
-                mData.Attributes(ISAFObjectAttributeEnum.soaError) = mError
+                mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+                mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = mError
                 Return False
             End If
             Dim result As Boolean = mData.Update()
@@ -296,7 +296,7 @@ Partial Public Class GARegister5Cat
     End Function
         ' Re-query the object based on current criteria
 
-        Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindDown) As Boolean Implements ISAFObject.Find
+        Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
         Dim result As Boolean = mData.Find(vFind, direction)
         ISAFObject_Find = result
     End Function
@@ -335,7 +335,7 @@ Partial Public Class GARegister5Cat
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 'subobject
-                mData.let_Attributes(ISAFObjectAttributeEnum.soaUpdateSubObjects, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 ' Only the first dot splits the name. For "A.B.C", field A is the sub-object and
                 ' "B.C" is passed to it.
                 Dim Pos As Integer = InStr(1, pIndex, ".")
@@ -407,7 +407,7 @@ Partial Public Class GARegister5Cat
             Select Case index
                 ' These index definitions match the IndexType settings in InitFields: a clustered
                 ' primary key on ID and unique indexes on DXCODE and CODE.
-                Case ISAFObjectAttributeEnum.soaIndexes
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim mParams As ISAFParams = mSAFConnect.Parent.NewISAFParams
                     ParamsValue(mParams, "Clustered") = "ID"
                     ParamsValue(mParams, "Primary") = "ID"
@@ -416,18 +416,18 @@ Partial Public Class GARegister5Cat
                     ParamsValue(mParams, "U_GARegister5Cat_CODE", "Unique") = True
                     ParamsValue(mParams, "U_GARegister5Cat_CODE", "Field_1") = "CODE"
                     Return mParams
-                Case ISAFObjectAttributeEnum.soaChildren
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     ' Each row gives a child type, the column in it that refers to this entry, and
                     ' a flag.
                     Dim Children(,) As Object = {{"GARegister5CatRel", "IDGAREGISTER5CAT", False}, {"BPBalance", "IDGAREGISTER5CAT", False}, {"BPDaybook", "IDGAREGISTER5CAT", False}, {"BPFlow", "IDGAREGISTER5CAT", False}, {"BPGLedger", "IDGAREGISTER5CAT", False}}
                     Return Children
-                Case ISAFObjectAttributeEnum.soaError
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.soaArchive
+                Case ISAFObjectAttributeEnum.saoModified
                     Return False
-                Case ISAFObjectAttributeEnum.soaBin
+                Case ISAFObjectAttributeEnum.saoLocked
                     Return False
-                Case ISAFObjectAttributeEnum.soaScope
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     Return 3041
                 ' Any attribute not overridden here comes from the engine object.
                 Case Else

@@ -29,7 +29,7 @@ Public Class GBRegister1
             ' The engine's own check runs first, and its error text is copied so that callers
             ' reading ErrorDescription from this object get it.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saAttrErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
 
@@ -41,7 +41,7 @@ Public Class GBRegister1
             ' Both DBNull and an empty string count as missing. The message is the translated
             ' field name followed by the translated error text.
             If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.sfDEFAULT, SAFLanguageEnum.sfSESSION) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.sfDEFAULT, SAFLanguageEnum.sfSESSION)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                 Return False
             End If
 
@@ -78,12 +78,12 @@ Public Class GBRegister1
             ' Val then CLng turns TargetID into a number before it goes into the SQL text, so text
             ' that is not numeric becomes 0 instead of SQL.
             myTargetData = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & _
-                            " WHERE ID=" & CLng(Val(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.sfREADONLY)
+                            " WHERE ID=" & CLng(Val(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.srtReadOnly)
 
             ' No log is written when the target row is not found. The logged ID is the raw
             ' TargetID parameter, not the converted number.
             If Not myTargetData.EOF Then
-                mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, ISAFObject_SAFType, ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", CStr(myTargetData.Field("Code")), 0)
+                mSAFConnect.WriteLog(LogActionEnum.sloUpdate, ISAFObject_SAFType, ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", CStr(myTargetData.Field("Code")), 0)
             End If
             myTargetData = Nothing
         End If
@@ -119,90 +119,90 @@ Public Class GBRegister1
             objField = .newField()
             With objField
                 .Name = "ID"
-                .FType = SAFDataType.sfINTEGER
-                .Attributes(ISAFFieldAttributeEnum.saFldVirtual) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldPKey) = True
-                .IndexType = IndexTypeEnum.saPrimaryKey
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(objField)
 
             objField = .newField()
             With objField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.sfSMALL
-                .Attributes(ISAFFieldAttributeEnum.saFldPKey) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(objField)
 
             objField = .newField()
             With objField
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.sfSTRING
+                .FType = SAFDataType.sdtVarChar
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.saFldSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(objField)
 
             objField = .newField()
             With objField
                 .Name = "TS"
-                .FType = SAFDataType.sfDATE
-                .Attributes(ISAFFieldAttributeEnum.saFldPKey) = True
+                .FType = SAFDataType.sdtTimeStamp
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(objField)
 
             objField = .newField()
             With objField
                 .Name = "NAME"
-                .FType = SAFDataType.sfSTRING
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(objField)
 
             objField = .newField()
             With objField
                 .Name = "EXPORTCODE"
-                .FType = SAFDataType.sfSTRING
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(objField)
 
             objField = .newField()
             With objField
                 .Name = "DXCODE"
-                .FType = SAFDataType.sfSTRING
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
                 ' The unique index here and on CODE must match the U_GBRegister1_DXCODE and
                 ' U_GBRegister1_CODE entries returned for saAttrCValidations.
-                .IndexType = IndexTypeEnum.saUniqueIndex
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(objField)
 
             objField = .newField()
             With objField
                 .Name = "CODE"
-                .FType = SAFDataType.sfSTRING
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldSystem) = True
-                .IndexType = IndexTypeEnum.saUniqueIndex
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(objField)
 
             objField = .newField()
             With objField
                 .Name = "GBREGISTER1CATREL"
-                .FType = SAFDataType.sfLINK
+                .FType = SAFDataType.sdtObject
                 .LinkObject = "GBREGISTER1CATREL"
                 ' Child rows are loaded with IDGBREGISTER1 equal to this record's ID, as set in
                 ' the link property below.
-                .LinkAttributes = LinkAttributeEnum.saLinkMultiple + LinkAttributeEnum.saLinkDirectAggregation
+                .LinkAttributes = LinkAttributeEnum.safLinkToMember + LinkAttributeEnum.safLinkedField
                 .LinkQuery = "IDGBREGISTER1=<?>"
                 With .LinkProperty
                     .Name = "IDGBREGISTER1"
@@ -270,8 +270,8 @@ Public Class GBRegister1
         ' message on mData before the engine Update is reached.
         If strMessage <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.saAttrIsUpdate) = False
-            mData.Attributes(ISAFObjectAttributeEnum.saAttrErrorDescription) = strMessage
+            mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = strMessage
             ISAFObject_Update = False
             Exit Function
         End If
@@ -334,7 +334,7 @@ Public Class GBRegister1
 
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindAtEnd) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
 
         ISAFObject_Find = mData.Find(vFind, direction)
 
@@ -372,7 +372,7 @@ Public Class GBRegister1
             If IsReference(value) AndAlso TypeOf value IsNot String Then
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                mData.Let_Attributes(ISAFObjectAttributeEnum.saAttrValidate, True)
+                mData.Let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim lngPos As Integer
                 lngPos = InStr(1, pIndex, ".", CompareMethod.Binary)
                 CType(mData.Field(Left(pIndex, lngPos - 1)), ISAFObject).Field(Mid(pIndex, lngPos + 1)) = value
@@ -436,7 +436,7 @@ Public Class GBRegister1
 
                 ' Describes the clustered and primary key on ID and the unique indexes on DXCODE
                 ' and CODE. Keep this in step with the IndexType settings in InitFields.
-                Case ISAFObjectAttributeEnum.saAttrCValidations
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim cParms As ISAFParams
                     cParms = mSAFConnect.Parent.newISAFParams()
 
@@ -449,7 +449,7 @@ Public Class GBRegister1
 
                     Return cParms
 
-                Case ISAFObjectAttributeEnum.saAttrLinks
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     ' Each row is object name, foreign-key column and a flag. The bound 42 is
                     ' inclusive, giving 43 rows, so adding a link needs the bound raised.
                     ' BPGLedgerRow appears twice because it refers to this register through two
@@ -500,18 +500,18 @@ Public Class GBRegister1
                     varMember(42, 0) = "WRShiftRow" : varMember(42, 1) = "IDGBREGISTER1" : varMember(42, 2) = True
                     Return varMember
 
-                Case ISAFObjectAttributeEnum.saAttrErrorDescription
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
 
                 ' Locked and Checklock are answered here as False and never passed on to the
                 ' engine.
-                Case ISAFObjectAttributeEnum.saAttrLocked
+                Case ISAFObjectAttributeEnum.saoModified
                     Return False
 
-                Case ISAFObjectAttributeEnum.saAttrChecklock
+                Case ISAFObjectAttributeEnum.saoLocked
                     Return False
 
-                Case ISAFObjectAttributeEnum.saAttrVersion
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     Return 3042 'GBR1 object version
 
                 Case Else

@@ -38,7 +38,7 @@ Public Class GBRegister1Cat
          ' The inner object's own check runs first, and its error text is copied so the Attributes
          ' getter can return it.
          If Not mData.IsValid Then
-            mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFDataErrorDescription)
+            mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
             Return False
          End If
          ' With no current record there is nothing to check, so this counts as valid.
@@ -102,82 +102,82 @@ Public Class GBRegister1Cat
       field = fields.newField
       With field
          .Name = "ID"
-         .FType = SAFDataType.SLong
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldClustered) = True
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldUnique) = True
-         .IndexType = IndexTypeEnum.SAFDefaultIndex
+         .FType = SAFDataType.sdtInteger
+         .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+         .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+         .IndexType = IndexTypeEnum.indUnique
       End With
       fields.Add(field)
       field = fields.newField
       With field
          .Name = "SYS_FLAGS"
-         .FType = SAFDataType.SInteger
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldUnique) = True
+         .FType = SAFDataType.sdtText
+         .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
       End With
       fields.Add(field)
       field = fields.newField
       With field
          .Name = "RECORD_STATE"
-         .FType = SAFDataType.SString
+         .FType = SAFDataType.sdtVarChar
          .Size = 1
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
+         .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
       End With
       fields.Add(field)
       field = fields.newField()
       With field
          .Name = "TS"
-         .FType = SAFDataType.SDate
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldUnique) = True
+         .FType = SAFDataType.sdtTimeStamp
+         .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
       End With
       fields.Add(field)
       field = fields.newField
       With field
          .Name = "NAME"
-         .FType = SAFDataType.SString
+         .FType = SAFDataType.sdtVarChar
          .Size = 127
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
+         .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+         .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
       End With
       fields.Add(field)
       field = fields.newField
       With field
          .Name = "DXCODE"
-         .FType = SAFDataType.SString
+         .FType = SAFDataType.sdtVarChar
          .Size = 127
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
+         .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+         .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
          ' DXCODE and CODE use the same index type. The default params below declare a separate
          ' unique index for each.
-         .IndexType = IndexTypeEnum.SAFDXCodeIndex
+         .IndexType = IndexTypeEnum.indDunique
       End With
       fields.Add(field)
       field = fields.newField
       With field
          .Name = "CODE"
-         .FType = SAFDataType.SString
+         .FType = SAFDataType.sdtVarChar
          .Size = 127
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
-         .IndexType = IndexTypeEnum.SAFDXCodeIndex
+         .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+         .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+         .IndexType = IndexTypeEnum.indDunique
       End With
       fields.Add(field)
       field = fields.newField
       With field
          .Name = "CATEGORY"
-         .FType = SAFDataType.SString
+         .FType = SAFDataType.sdtVarChar
          .Size = 127
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
+         .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+         .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
       End With
       fields.Add(field)
       field = fields.newField
       With field
          .Name = "GBREGISTER1CATREL"
-         .FType = SAFDataType.SARRAY
+         .FType = SAFDataType.sdtObject
          .LinkObject = "GBREGISTER1CATREL"
          ' The category is the master of its relation rows, and the minimum-cardinality rule is
          ' ignored for them.
-         .LinkAttributes = LinkAttributeEnum.SAFLinkMasterObject Or LinkAttributeEnum.SAFLinkIgnoreMinCard
+         .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField Or LinkAttributeEnum.safLinkCascade
          .LinkQuery = "IDGBREGISTER1CAT=<?>"
          ' Child rows are matched on their IDGBREGISTER1CAT column against this record's ID.
          With .LinkProperty
@@ -225,8 +225,8 @@ Public Class GBRegister1Cat
       ret = SAFServFunctions.CheckUniqueFields(mData)
       If ret <> "" Then
          ISAFObject_CancelUpdate()
-         mData.Attributes(ISAFObjectAttributeEnum.SAFSaved) = False
-         mData.Attributes(ISAFObjectAttributeEnum.SAFDataErrorDescription) = ret
+         mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+         mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = ret
          Return False
       End If
       result = mData.Update
@@ -271,7 +271,7 @@ Public Class GBRegister1Cat
       Return mData.Requery(memberQuery, deep, localQuery)
    End Function
 
-   Private Function ISAFObject_Find(vFind As String, Optional direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindGreaterOrEqual) As Boolean Implements ISAFObject.Find
+   Private Function ISAFObject_Find(vFind As String, Optional direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
       Return mData.Find(vFind, direction)
    End Function
 
@@ -307,7 +307,7 @@ Public Class GBRegister1Cat
             ' A dotted name is split at the first dot: "A.B.C" sets "B.C" on the object held in
             ' field A, and the object is flagged as having a virtual property.
             If InStr(1, pIndex, ".") > 0 Then
-               mData.Attributes(ISAFObjectAttributeEnum.SAFVirtualProperty) = True
+               mData.Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex) = True
                Dim pos As Integer = InStr(1, pIndex, ".")
                With CType(mData.Field(Left(pIndex, pos - 1)), ISAFObject)
                   .Field(Mid(pIndex, pos + 1)) = value
@@ -371,7 +371,7 @@ Public Class GBRegister1Cat
       Get
          Dim params As ISAFParams
          Select Case index
-            Case ISAFObjectAttributeEnum.SAFDefaultParams
+            Case ISAFObjectAttributeEnum.saoGroupings
                params = mSAFConnect.Parent.newISAFParams
                SAFServFunctions.ParamsValue(params, {"Clustered"}) = "ID"
                SAFServFunctions.ParamsValue(params, {"Primary"}) = "ID"
@@ -380,7 +380,7 @@ Public Class GBRegister1Cat
                SAFServFunctions.ParamsValue(params, {"U_GBRegister1Cat_CODE", "Unique"}) = True
                SAFServFunctions.ParamsValue(params, {"U_GBRegister1Cat_CODE", "Field_1"}) = "CODE"
                Return params
-            Case ISAFObjectAttributeEnum.SAFDBDetail
+            Case ISAFObjectAttributeEnum.saoCrossLinks
                ' Bounds are inclusive, giving 5 rows by 3 columns. Each row holds a dependent
                ' table, its foreign-key column to this table, and a False flag.
                Dim DBDetail(,) As Object = New Object(4, 2) {}
@@ -400,13 +400,13 @@ Public Class GBRegister1Cat
                DBDetail(4, 1) = "IDGBREGISTER1CAT"
                DBDetail(4, 2) = False
                Return DBDetail
-            Case ISAFObjectAttributeEnum.SAFDataErrorDescription
+            Case ISAFObjectAttributeEnum.saoErrorDescription
                Return mErrorDescription
-            Case ISAFObjectAttributeEnum.SAFDontCheckMandatoryFields
+            Case ISAFObjectAttributeEnum.saoModified
                Return False
-            Case ISAFObjectAttributeEnum.SAFExcludeForPaymentCapacity
+            Case ISAFObjectAttributeEnum.saoLocked
                Return False
-            Case ISAFObjectAttributeEnum.SAFVersion
+            Case ISAFObjectAttributeEnum.saoTransactionID
                Return 3026
             Case Else
                Return mData.Attributes(index)

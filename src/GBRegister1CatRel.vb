@@ -29,7 +29,7 @@ Public Class GBRegister1CatRel : Implements ISAFObject
       Dim lLngObjectID As Integer
       Dim lLngObjectCatID As Integer
 
-      If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.OBJ_ATTR_ISEMPTYREC)) Then
+      If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.saoUnbound)) Then
         ' Derives the register name from SAFType by dropping the last six characters:
         ' "GBRegister1CatRel" becomes "GBRegister1", giving fields "IDGBRegister1" and
         ' "IDGBRegister1Cat". Renaming SAFType changes the fields read here.
@@ -42,14 +42,14 @@ Public Class GBRegister1CatRel : Implements ISAFObject
         If lLngObjectID <> 0 And lLngObjectCatID <> 0 Then
           If Not CheckCategory(mSAFConnect, lStrObject, lLngObjectID, lLngObjectCatID) Then
             ' Returns at once, so mData.IsValid is not called when the category is rejected.
-            mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.safLanguageLocal, SAFLanguageEnum.safLanguageUniversal)
+            mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
             Return False
           End If
         End If
       End If
 
       lBooReturn = mData.IsValid
-      If Not lBooReturn Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.OBJ_ATTR_ERRORDESCRIPTION)
+      If Not lBooReturn Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
       ' At EOF the result is True even if mData.IsValid failed. mErrorDescription may still hold
       ' that failure's text.
       If mData.EOF Then Return True
@@ -80,46 +80,46 @@ Public Class GBRegister1CatRel : Implements ISAFObject
     lObjNewField = lObjFields.newField()
     With lObjNewField
       .Name = "ID"
-      .FType = SAFDataType.safInteger
-      .Attributes(ISAFFieldAttributeEnum.safFieldAttrIsAutoIncrement) = True
-      .Attributes(ISAFFieldAttributeEnum.safFieldAttrIsNotUpdateable) = True
-      .IndexType = IndexTypeEnum.INDEX_PRIMARYKEY
+      .FType = SAFDataType.sdtInteger
+      .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+      .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+      .IndexType = IndexTypeEnum.indUnique
     End With
     lObjFields.Add(lObjNewField)
     lObjNewField = lObjFields.newField()
     With lObjNewField
       .Name = "SYS_FLAGS"
-      .FType = SAFDataType.safLong
-      .Attributes(ISAFFieldAttributeEnum.safFieldAttrIsNotUpdateable) = True
+      .FType = SAFDataType.sdtText
+      .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
     End With
     lObjFields.Add(lObjNewField)
 
     lObjNewField = lObjFields.newField()
     With lObjNewField
       .Name = "IDGBREGISTER1CAT"
-      .FType = SAFDataType.safInteger
-      .Attributes(ISAFFieldAttributeEnum.safFieldAttrIsNotUpdateable) = True
-      .Attributes(ISAFFieldAttributeEnum.safFieldAttrMustEnter) = True
+      .FType = SAFDataType.sdtInteger
+      .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+      .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
       ' Index 1 on the category ID. The index named in OBJ_ATTR_CLUSTEREDPARAMS names this same
       ' field.
-      .IndexType = IndexTypeEnum.INDEX_1
+      .IndexType = IndexTypeEnum.indSecondary
     End With
     lObjFields.Add(lObjNewField)
 
     lObjNewField = lObjFields.newField()
     With lObjNewField
       .Name = "IDGBREGISTER1"
-      .FType = SAFDataType.safInteger
-      .Attributes(ISAFFieldAttributeEnum.safFieldAttrIsNotUpdateable) = True
-      .Attributes(ISAFFieldAttributeEnum.safFieldAttrMustEnter) = True
+      .FType = SAFDataType.sdtInteger
+      .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+      .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
     End With
     lObjFields.Add(lObjNewField)
     lObjNewField = lObjFields.newField()
     With lObjNewField
       .Name = "GBREGISTER1CAT"
-      .FType = SAFDataType.safLink
+      .FType = SAFDataType.sdtLink
       .LinkObject = "GBREGISTER1CAT"
-      .LinkAttributes = LinkAttributeEnum.LINK_IMMEDIATEUPDATE
+      .LinkAttributes = LinkAttributeEnum.safLinkInstance
       ' The linked category record is found by matching its ID to this record's IDGBREGISTER1CAT,
       ' set through LinkProperty below.
       .LinkQuery = "ID=<?>"
@@ -133,9 +133,9 @@ Public Class GBRegister1CatRel : Implements ISAFObject
     lObjNewField = lObjFields.newField()
     With lObjNewField
       .Name = "GBREGISTER1"
-      .FType = SAFDataType.safLink
+      .FType = SAFDataType.sdtLink
       .LinkObject = "GBREGISTER1"
-      .LinkAttributes = LinkAttributeEnum.LINK_IMMEDIATEUPDATE
+      .LinkAttributes = LinkAttributeEnum.safLinkInstance
       .LinkQuery = "ID=<?>"
       With .LinkProperty
         .Name = "ID"
@@ -246,7 +246,7 @@ Public Class GBRegister1CatRel : Implements ISAFObject
       If IsReference(vNewValue) AndAlso Not TypeOf (vNewValue) Is String Then
         mData.Field(pIndex) = vNewValue
       ElseIf InStr(1, pIndex, ".") > 0 Then
-        mData.let_Attributes(ISAFObjectAttributeEnum.OBJ_ATTR_SETWITHPOINT, True)
+        mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
         Dim Pos As Integer
         Pos = InStr(1, pIndex, ".")
         Dim obj As ISAFObject
@@ -312,20 +312,20 @@ Public Class GBRegister1CatRel : Implements ISAFObject
       Select Case Index
         ' Field names here must match InitFields. The table clusters on IDGBRegister1, has primary
         ' key ID, and has index "I_GBRegister1CatRel_IDGBREGISTER1CAT" on IDGBREGISTER1CAT.
-        Case ISAFObjectAttributeEnum.OBJ_ATTR_CLUSTEREDPARAMS
+        Case ISAFObjectAttributeEnum.saoGroupings
           lParams = mSAFConnect.Parent.newISAFParams
           ParamsValue(lParams, "Clustered") = "IDGBRegister1"
           ParamsValue(lParams, "Primary") = "ID"
           ParamsValue(lParams, "I_GBRegister1CatRel_" & "IDGBREGISTER1CAT", "Field_1") = "IDGBREGISTER1CAT"
           Return lParams
-        Case ISAFObjectAttributeEnum.OBJ_ATTR_ERRORDESCRIPTION
+        Case ISAFObjectAttributeEnum.saoErrorDescription
           Return mErrorDescription
         ' Fixed to False for this object and not passed to the data object.
-        Case ISAFObjectAttributeEnum.OBJ_ATTR_APPENDCHILDRENCLAUSE
+        Case ISAFObjectAttributeEnum.saoModified
           Return False
-        Case ISAFObjectAttributeEnum.OBJ_ATTR_COLLECTBYAPPLINES
+        Case ISAFObjectAttributeEnum.saoLocked
           Return False
-        Case ISAFObjectAttributeEnum.OBJ_ATTR_CATRELERROR
+        Case ISAFObjectAttributeEnum.saoTransactionID
           Return 3018 'Catrel Error
         Case Else
           Return mData.Attributes(Index)

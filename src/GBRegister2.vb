@@ -23,7 +23,7 @@ Partial Public Class GBRegister2
 	Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
 		Get
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
             ' With no current record there is nothing to check, so the object counts as valid.
@@ -62,13 +62,13 @@ Partial Public Class GBRegister2
         Next
         ' The audit entry is written once after the loop, whether or not any merge succeeded, and
         ' only when auditing covers all actions.
-        If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0) = LogActionEnum.AllActions Then
+        If mSAFConnect.GetAudit(0, "REGISTER", Me.ISAFObject_SAFType, 0) = AuditActionEnum.sfAudEdit Then
             ' Appending "" and applying Val turns a missing or empty TargetID into 0, and CLng
             ' keeps the SQL fragment numeric.
-            AggrRecordset = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CLng(Val(ParamsValue([params], ("TargetID")) & "")))
+            AggrRecordset = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.ISAFObject_SAFType & " WHERE ID=" & CLng(Val(ParamsValue([params], ("TargetID")) & "")))
             ' If no record has that ID, nothing is logged.
             If (Not AggrRecordset.EOF) Then
-                mSAFConnect.WriteLog(LogActionEnum.laUpdate, Me.SAFType, ParamsValue([params], ("TargetID")), Me.SAFType & " Aggregated/Updated", AggrRecordset.Field("Code"))
+                mSAFConnect.WriteLog(LogActionEnum.sloUpdate, Me.ISAFObject_SAFType, ParamsValue([params], ("TargetID")), Me.ISAFObject_SAFType & " Aggregated/Updated", AggrRecordset.Field("Code"))
             End If
             AggrRecordset = Nothing
         End If
@@ -109,85 +109,85 @@ Partial Public Class GBRegister2
         With FLD
             .Name = "ID"
             .FType = SAFDataType.sdtInteger
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afIsKey) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afFixedFormat) = True
-            .IndexType = IndexTypeEnum.ascending
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSystem) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
+            .IndexType = IndexTypeEnum.indUnique
         End With
         FLDS.Add(FLD)
 
         FLD = FLDS.newField
         With FLD
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.sdtIntegerFlag
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afFixedFormat) = True
+            .FType = SAFDataType.sdtText
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
         End With
         FLDS.Add(FLD)
 
         FLD = FLDS.newField
         With FLD
             .Name = "RECORD_STATE"
-            .FType = SAFDataType.sdtString
+            .FType = SAFDataType.sdtVarChar
             .Size = 1
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afWordProcessingField) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         FLDS.Add(FLD)
 
         FLD = FLDS.newField
         With FLD
             .Name = "TS"
-            .FType = SAFDataType.sdtDateTime
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afFixedFormat) = True
+            .FType = SAFDataType.sdtTimeStamp
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
         End With
         FLDS.Add(FLD)
 
         FLD = FLDS.newField
         With FLD
             .Name = "NAME"
-            .FType = SAFDataType.sdtString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afAddToHistoryFields) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afWordProcessingField) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         FLDS.Add(FLD)
         FLD = FLDS.newField
         With FLD
             .Name = "EXPORTCODE"
-            .FType = SAFDataType.sdtString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afAddToHistoryFields) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afWordProcessingField) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         FLDS.Add(FLD)
 
         FLD = FLDS.newField
         With FLD
             .Name = "DXCODE"
-            .FType = SAFDataType.sdtString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afAddToHistoryFields) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afWordProcessingField) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
             ' DXCODE and CODE carry indexes here, and sClusterInfo declares both as unique.
-            .IndexType = IndexTypeEnum.descending
+            .IndexType = IndexTypeEnum.indDunique
         End With
         FLDS.Add(FLD)
 
         FLD = FLDS.newField
         With FLD
             .Name = "CODE"
-            .FType = SAFDataType.sdtString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afAddToHistoryFields) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.afWordProcessingField) = True
-            .IndexType = IndexTypeEnum.descending
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
+            .IndexType = IndexTypeEnum.indDunique
         End With
         FLDS.Add(FLD)
 
         FLD = FLDS.newField
         With FLD
             .Name = "GBREGISTER2CATREL"
-            .FType = SAFDataType.sdtMDAX
+            .FType = SAFDataType.sdtObject
             .LinkObject = "GBREGISTER2CATREL"
-            .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.lnEditable Or LinkAttributeEnum.lnNoUpdate
+            .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField
             ' Chr(63) is "?", so the link query reads IDGBREGISTER2=<?>. The link property below
             ' pairs IDGBREGISTER2 with this record's ID.
             .LinkQuery = "IDGBREGISTER2=<" & Chr(63) & ">"
@@ -248,8 +248,8 @@ Partial Public Class GBRegister2
             ' The pending edit is cancelled first, then the object is flagged as having no data
             ' and given the conflict text. mData.Update is never reached on this path.
             Call ISAFObject_CancelUpdate()
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sHasData) = False
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sErrorDescription) = UFLD
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoItemBlocked) = False
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription) = UFLD
             Return False
         End If
         result = mData.Update
@@ -285,7 +285,7 @@ Partial Public Class GBRegister2
     Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Requery
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
-	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.sdFirst) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
+	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
 		ISAFObject_Find = mData.Find(vFind, direction)
     End Function
     Private Function ISAFObject_ChangeStructure(ByVal newFields As ISAFFields) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.ChangeStructure
@@ -315,7 +315,7 @@ Partial Public Class GBRegister2
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then '---this is done for compatibility with vb5 REGDATA.Field("CATREGISTERS.CODE") = xxx
                 ' The data object is marked local before the linked object is fetched and written.
-                mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sIsLocal, True)
+                mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim lpos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim drddRec As ISAFObject = mData.Field(Left(pIndex, lpos - 1))
                 drddRec.Field(Mid(pIndex, lpos + 1)) = Value
@@ -371,7 +371,7 @@ Partial Public Class GBRegister2
 			Select Case index
                 ' ID is both clustered and primary. DXCODE and CODE each get a single-field unique
                 ' index whose names follow the pattern U_<type>_<field>.
-                Case ISAFObjectAttributeEnum.sClusterInfo
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim res As SAFParamsTypeLib.ISAFParams
                     res = mSAFConnect.Parent.newISAFParams
                     ParamsValue(res, "Clustered") = "ID"
@@ -381,7 +381,7 @@ Partial Public Class GBRegister2
                     ParamsValue(res, "U_GBRegister2_CODE", "Unique") = True
                     ParamsValue(res, "U_GBRegister2_CODE", "Field_1") = "CODE"
                     ISAFObject_Attributes = res
-                Case ISAFObjectAttributeEnum.sDependency
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     ' The bounds are inclusive, so this holds 43 rows of 3 columns (table, column
                     ' that stores this register's ID, flag); adding a dependency means raising the
                     ' first bound as well as filling the new row.
@@ -518,15 +518,15 @@ Partial Public Class GBRegister2
                     res(42, 1) = "IDGBREGISTER2"
                     res(42, 2) = True
                     ISAFObject_Attributes = res
-                Case ISAFObjectAttributeEnum.sErrorDescription
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
                 ' These attributes always report False. They do not block the AddNew or Delete
                 ' methods, which forward to the data object unconditionally.
-                Case ISAFObjectAttributeEnum.sCanAddNew
+                Case ISAFObjectAttributeEnum.saoModified
                     Return False
-                Case ISAFObjectAttributeEnum.sCanDelete
+                Case ISAFObjectAttributeEnum.saoLocked
                     Return False
-                Case ISAFObjectAttributeEnum.sForceID
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     Return 3046
                 Case Else
                     Return mData.Attributes(index)

@@ -32,7 +32,7 @@ Public Class GBRegister2Cat
             ' The wrapped object is checked first, and its error text is copied so ErrDescription
             ' reports it.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ErrDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
             ' With no current record there is nothing to check, so the object counts as valid.
@@ -100,27 +100,27 @@ Public Class GBRegister2Cat
             fld = .newField
             With fld
                 .Name = "ID"
-                .FType = SAFDataType.typeDouble
-                .Attributes(ISAFFieldAttributeEnum.Primary) = True
-                .Attributes(ISAFFieldAttributeEnum.Hidden) = True
-                .IndexType = IndexTypeEnum.idxPrimary
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.typeInteger
-                .Attributes(ISAFFieldAttributeEnum.Hidden) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(fld)
 
             fld = .newField
             With fld
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.typeShortText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.Calculated) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
 
             End With
             .Add(fld)
@@ -128,8 +128,8 @@ Public Class GBRegister2Cat
             fld = .newField
             With fld
                 .Name = "TS"
-                .FType = SAFDataType.typeTimestamp
-                .Attributes(ISAFFieldAttributeEnum.Hidden) = True
+                .FType = SAFDataType.sdtTimeStamp
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
 
             End With
             .Add(fld)
@@ -137,10 +137,10 @@ Public Class GBRegister2Cat
             fld = .newField
             With fld
                 .Name = "NAME"
-                .FType = SAFDataType.typeShortText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.Writeable) = True
-                .Attributes(ISAFFieldAttributeEnum.Calculated) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
 
             End With
             .Add(fld)
@@ -148,11 +148,11 @@ Public Class GBRegister2Cat
             fld = .newField
             With fld
                 .Name = "DXCODE"
-                .FType = SAFDataType.typeShortText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.Writeable) = True
-                .Attributes(ISAFFieldAttributeEnum.Calculated) = True
-                .IndexType = IndexTypeEnum.idxOrder
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
 
             End With
             .Add(fld)
@@ -160,11 +160,11 @@ Public Class GBRegister2Cat
             fld = .newField
             With fld
                 .Name = "CODE"
-                .FType = SAFDataType.typeShortText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.Writeable) = True
-                .Attributes(ISAFFieldAttributeEnum.Calculated) = True
-                .IndexType = IndexTypeEnum.idxOrder
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
 
             End With
             .Add(fld)
@@ -172,10 +172,10 @@ Public Class GBRegister2Cat
             fld = .newField
             With fld
                 .Name = "CATEGORY"
-                .FType = SAFDataType.typeShortText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.Writeable) = True
-                .Attributes(ISAFFieldAttributeEnum.Calculated) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
 
             End With
             .Add(fld)
@@ -183,11 +183,11 @@ Public Class GBRegister2Cat
             fld = .newField
             With fld
                 .Name = "GBREGISTER2CATREL"
-                .FType = SAFDataType.typeLink
+                .FType = SAFDataType.sdtObject
                 .LinkObject = "GBREGISTER2CATREL"
                 ' Child rows are cascaded and expanded automatically but cannot be edited through
                 ' this link.
-                .LinkAttributes = LinkAttributeEnum.linkCascade Or LinkAttributeEnum.linkAutoExpand Or LinkAttributeEnum.linkReadOnly
+                .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField Or LinkAttributeEnum.safLinkCascade
                 .LinkQuery = "IDGBREGISTER2CAT=<?>"
                 ' The link fills IDGBREGISTER2CAT in the query from this record's ID.
                 With .LinkProperty
@@ -225,7 +225,7 @@ Public Class GBRegister2Cat
         ' UpdateRegisterXML user option is on.
         If CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
-        ElseIf CBool(mSAFConnect.GetUserOption(SAFUserOptionEnum.GenericOption, "GDocument", "UpdateRegisterXML", 0, False)) Then
+        ElseIf CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then
             mData.Field("DXCode") = mData.Field("Code")
         End If
 
@@ -244,8 +244,8 @@ Public Class GBRegister2Cat
             ' message is stored, so callers read the reason through ErrDescription.
             ISAFObject_CancelUpdate()
 
-            mData.Attributes(ISAFObjectAttributeEnum.IsValid) = False
-            mData.Attributes(ISAFObjectAttributeEnum.ErrDescription) = err
+            mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = err
             Return False
         End If
 
@@ -292,7 +292,7 @@ Public Class GBRegister2Cat
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.Forward) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -326,7 +326,7 @@ Public Class GBRegister2Cat
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                mData.let_Attributes(ISAFObjectAttributeEnum.IsTimeStamped, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim ppos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim s As ISAFObject = mData.Field(Left(pIndex, ppos - 1))
                 s.Field(Mid(pIndex, ppos + 1)) = Value
@@ -390,7 +390,7 @@ Public Class GBRegister2Cat
             Select Case index
                 ' These indexes make DXCODE and CODE each unique and cluster on ID. Adding a
                 ' unique field means adding a matching entry here.
-                Case ISAFObjectAttributeEnum.Index
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim params As SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
                     ParamsValue(params, "Clustered") = "ID"
                     ParamsValue(params, "Primary") = "ID"
@@ -403,7 +403,7 @@ Public Class GBRegister2Cat
                     Return params
 
                 ' Each row lists a table that refers to this one through IDGBREGISTER2CAT.
-                Case ISAFObjectAttributeEnum.Relations
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     Dim arr(,) As Object = {{"GBRegister2CatRel", "IDGBREGISTER2CAT", False}, _
                                             {"BPBalance", "IDGBREGISTER2CAT", False}, _
                                             {"BPDaybook", "IDGBREGISTER2CAT", False}, _
@@ -412,16 +412,16 @@ Public Class GBRegister2Cat
 
                     Return arr
 
-                Case ISAFObjectAttributeEnum.ErrDescription
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
 
                 ' Valid and IsColumn always report False here and never reach the wrapped object.
-                Case ISAFObjectAttributeEnum.Valid
+                Case ISAFObjectAttributeEnum.saoModified
                     Return False
 
-                Case ISAFObjectAttributeEnum.IsColumn
+                Case ISAFObjectAttributeEnum.saoLocked
                     Return False
-                Case ISAFObjectAttributeEnum.ACL
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     Return 3023
             End Select
             ' Every attribute not handled above comes from the wrapped object.

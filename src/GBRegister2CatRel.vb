@@ -24,7 +24,7 @@ Public Class GBRegister2CatRel
             Dim mIsValid As Boolean
 
             ' Read-only objects skip the category check and go straight to the generic validation.
-            If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.safReadOnly)) Then
+            If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.saoUnbound)) Then
                 Dim BaseName As String
                 Dim mo As ISAFObject
 
@@ -38,7 +38,7 @@ Public Class GBRegister2CatRel
                 If CInt(mo.Field("ID" & BaseName)) <> 0 Then
                     If CInt(mo.Field("ID" & BaseName & "Cat")) <> 0 Then
                         If ServFunctions.SAFServFunctions.CheckCategory(mSAFConnect, BaseName, CInt(mo.Field("ID" & BaseName)), CInt(mo.Field("ID" & BaseName & "Cat"))) = False Then
-                            mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.saflngITALIAN, SAFLanguageEnum.saflngENGLISH)
+                            mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                             IsValid = False
                             ' Leaves without running the generic validation, so its errors are not
                             ' reported while the category is rejected.
@@ -52,7 +52,7 @@ Public Class GBRegister2CatRel
             mIsValid = mData.isValid
             ' Copied here because reading saflastError returns mErrorDescription instead of asking
             ' mData.
-            If mIsValid = False Then mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.saflastError))
+            If mIsValid = False Then mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription))
             ' With no current record this reports True even when the generic check failed, though
             ' mErrorDescription may still hold that failure's text.
             If mData.EOF Then
@@ -93,10 +93,10 @@ Public Class GBRegister2CatRel
         mField = mFields.newField
         With mField
             .name = "ID"
-            .FType = SAFDataType.saftNUMBER
-            .Attributes(ISAFFieldAttributeEnum.saffldKEY) = True
-            .Attributes(ISAFFieldAttributeEnum.saffldCEILING) = True
-            .IndexType = IndexTypeEnum.NoDuplicate
+            .FType = SAFDataType.sdtInteger
+            .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+            .IndexType = IndexTypeEnum.indUnique
         End With
         mFields.add(mField)
 
@@ -104,8 +104,8 @@ Public Class GBRegister2CatRel
         mField = mFields.newField
         With mField
             .name = "SYS_FLAGS"
-            .FType = SAFDataType.saftFLAGS
-            .Attributes(ISAFFieldAttributeEnum.saffldCEILING) = True
+            .FType = SAFDataType.sdtText
+            .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
         End With
         mFields.add(mField)
 
@@ -113,12 +113,12 @@ Public Class GBRegister2CatRel
         mField = mFields.newField
         With mField
             .name = "IDGBREGISTER2CAT"
-            .FType = SAFDataType.saftNUMBER
-            .Attributes(ISAFFieldAttributeEnum.saffldCEILING) = True
-            .Attributes(ISAFFieldAttributeEnum.saffldREQUIRED) = True
+            .FType = SAFDataType.sdtInteger
+            .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+            .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
             ' This non-unique index matches the I_GBRegister2CatRel_IDGBREGISTER2CAT entry
             ' reported by saflastSave.
-            .IndexType = IndexTypeEnum.Normal
+            .IndexType = IndexTypeEnum.indSecondary
         End With
         mFields.add(mField)
 
@@ -126,9 +126,9 @@ Public Class GBRegister2CatRel
         mField = mFields.newField
         With mField
             .name = "IDGBREGISTER2"
-            .FType = SAFDataType.saftNUMBER
-            .Attributes(ISAFFieldAttributeEnum.saffldCEILING) = True
-            .Attributes(ISAFFieldAttributeEnum.saffldREQUIRED) = True
+            .FType = SAFDataType.sdtInteger
+            .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+            .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
         End With
         ' No IndexType here; this column is reported as the clustered key under saflastSave
         ' instead.
@@ -138,10 +138,10 @@ Public Class GBRegister2CatRel
         mField = mFields.newField
         With mField
             .name = "GBREGISTER2CAT"
-            .FType = SAFDataType.saftOBJECT
+            .FType = SAFDataType.sdtLink
             ' The linked category is the one whose ID equals this row's IDGBREGISTER2CAT.
             .LinkObject = "GBREGISTER2CAT"
-            .LinkAttributes = LinkAttributeEnum.saflnkMANUALLINK
+            .LinkAttributes = LinkAttributeEnum.safLinkInstance
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .name = "ID"
@@ -154,9 +154,9 @@ Public Class GBRegister2CatRel
         mField = mFields.newField
         With mField
             .name = "GBREGISTER2"
-            .FType = SAFDataType.saftOBJECT
+            .FType = SAFDataType.sdtLink
             .LinkObject = "GBREGISTER2"
-            .LinkAttributes = LinkAttributeEnum.saflnkMANUALLINK
+            .LinkAttributes = LinkAttributeEnum.safLinkInstance
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .name = "ID"
@@ -224,7 +224,7 @@ Public Class GBRegister2CatRel
         Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saffndDOWN) As Boolean Implements ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
         Find = mData.Find(vFind, direction)
     End Function
 
@@ -260,7 +260,7 @@ Public Class GBRegister2CatRel
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 ' The change lands in the linked object, not in this row's fields, so this object
                 ' is flagged dirty first.
-                mData.let_Attributes(ISAFObjectAttributeEnum.safDirty, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim mo As ISAFObject
                 Dim nIndex As Integer
 
@@ -328,7 +328,7 @@ Public Class GBRegister2CatRel
             Select Case index
                 ' Builds a new params object on every read, describing the table's key layout:
                 ' clustered on IDGBRegister2, primary ID, plus one named index.
-                Case ISAFObjectAttributeEnum.saflastSave
+                Case ISAFObjectAttributeEnum.saoGroupings
                     'Oggetto per la lettura dei dati nella lista
                     mParams = mSAFConnect.Parent.newISAFParams()
                     ServFunctions.SAFServFunctions.ParamsValue(mParams, New String() {"Clustered"}) = "IDGBRegister2"
@@ -336,18 +336,18 @@ Public Class GBRegister2CatRel
                     ServFunctions.SAFServFunctions.ParamsValue(mParams, New String() {"I_GBRegister2CatRel_IDGBREGISTER2CAT", "Field_1"}) = "IDGBREGISTER2CAT"
                     Attributes = mParams
 
-                Case ISAFObjectAttributeEnum.saflastError
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
 
                 ' These language attributes return fixed values here and are never taken from
                 ' mData.
-                Case ISAFObjectAttributeEnum.saflngCurrent
+                Case ISAFObjectAttributeEnum.saoModified
                     Attributes = False
 
-                Case ISAFObjectAttributeEnum.saflngDefault
+                Case ISAFObjectAttributeEnum.saoLocked
                     Attributes = False
 
-                Case ISAFObjectAttributeEnum.saflngEnum
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     Attributes = 3017
 
                 Case Else

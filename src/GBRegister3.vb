@@ -22,7 +22,7 @@ Imports Mellaria.SAF.ServFunctions
     Private ReadOnly Property IsValid() As Boolean Implements  ISAFObject.IsValid
         Get
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttr_ERROR_DESCRIPTION)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             ElseIf mData.EOF Then
                 Return True
@@ -32,7 +32,7 @@ Imports Mellaria.SAF.ServFunctions
                 If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
                     ' The message is the translated field name followed by the translated error
                     ' text.
-                    mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.LanguageInt, SAFLanguageEnum.LanguageEng) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.LanguageInt, SAFLanguageEnum.LanguageEng)
+                    mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                     Return False
                 End If
                 Dim vReturn As Boolean = True
@@ -62,10 +62,10 @@ Imports Mellaria.SAF.ServFunctions
         If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
             ' TargetID goes through Val and CLng, so only a number reaches the SQL text.
             ' Non-numeric text becomes 0.
-            Dim rs As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CLng(Val(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
+            Dim rs As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CLng(Val(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.srtReadOnly)
             ' No log is written when no record has the target ID.
             If Not rs.EOF Then
-                mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, ISAFObject_SAFType, ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", rs.Field("Code"), 0)
+                mSAFConnect.WriteLog(LogActionEnum.sloUpdate, ISAFObject_SAFType, ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", rs.Field("Code"), 0)
             End If
             rs = Nothing
         End If
@@ -101,72 +101,72 @@ Imports Mellaria.SAF.ServFunctions
             f = .NewField
             With f
                 .Name = "ID"
-                .FType = SAFDataType.SAFInt
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_AUTO_INCREMENT) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_READ_ONLY) = True
-                .IndexType = IndexTypeEnum.IndexPrimary
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(f)
             f = .NewField
             With f
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAFLong
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_READ_ONLY) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(f)
             f = .NewField
             With f
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.SAFString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_STORED) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(f)
             f = .NewField
             With f
                 .Name = "TS"
-                .FType = SAFDataType.SAFDateTime
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_READ_ONLY) = True
+                .FType = SAFDataType.sdtTimeStamp
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(f)
             f = .NewField
             With f
                 .Name = "NAME"
-                .FType = SAFDataType.SAFString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_MUST_ENTER) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_STORED) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(f)
             f = .NewField
             With f
                 .Name = "EXPORTCODE"
-                .FType = SAFDataType.SAFString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_MUST_ENTER) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_STORED) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(f)
             f = .NewField
             With f
                 .Name = "DXCODE"
-                .FType = SAFDataType.SAFString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_MUST_ENTER) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
                 ' DXCODE and CODE carry secondary indexes. These match the unique constraints
                 ' listed under CLUSTERED_INDEXES, so the two places must change together.
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_STORED) = True
-                .IndexType = IndexTypeEnum.IndexSecondary
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(f)
             f = .NewField
             With f
                 .Name = "CODE"
-                .FType = SAFDataType.SAFString
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_MUST_ENTER) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttr_STORED) = True
-                .IndexType = IndexTypeEnum.IndexSecondary
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(f)
             f = .NewField
@@ -174,7 +174,7 @@ Imports Mellaria.SAF.ServFunctions
                 ' This child recordset is loaded with LinkQuery, where the placeholder takes this
                 ' record's ID through the IDGBREGISTER3 link property.
                 .Name = "GBREGISTER3CATREL"
-                .FType = SAFDataType.SAFRecordset
+                .FType = SAFDataType.sdtObject
                 .LinkObject = "GBREGISTER3CATREL"
                 .LinkAttributes = &H2001
                 .LinkQuery = "IDGBREGISTER3=<?>"
@@ -231,8 +231,8 @@ Imports Mellaria.SAF.ServFunctions
         ' the inner object, and Update returns False without writing.
         If vreturn <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttr_IN_UPDATE) = False
-            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttr_ERROR_DESCRIPTION) = vreturn
+            mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = vreturn
             Return False
         End If
         Return mData.Update
@@ -278,7 +278,7 @@ Imports Mellaria.SAF.ServFunctions
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements  ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements  ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -312,7 +312,7 @@ Imports Mellaria.SAF.ServFunctions
             If IsReference(Value) AndAlso Not TypeOf (Value) Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttr_IMPORTING_LOADING, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim ind As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim obj As ISAFObject = mData.Field(Left(pIndex, ind - 1))
                 obj.Field(Mid(pIndex, ind + 1)) = Value
@@ -377,7 +377,7 @@ Imports Mellaria.SAF.ServFunctions
             Select Case index
                 ' Declares the clustered and primary key on ID, plus a named unique constraint
                 ' each on DXCODE and CODE.
-                Case ISAFObjectAttributeEnum.SAFObjectAttr_CLUSTERED_INDEXES
+                Case ISAFObjectAttributeEnum.saoGroupings
                     params = mSAFConnect.Parent.newISAFParams
                     ParamsValue(params, "Clustered") = "ID"
                     ParamsValue(params, "Primary") = "ID"
@@ -386,7 +386,7 @@ Imports Mellaria.SAF.ServFunctions
                     ParamsValue(params, "U_GBRegister3_CODE", "Unique") = True
                     ParamsValue(params, "U_GBRegister3_CODE", "Field_1") = "CODE"
                     ISAFObject_Attributes = params
-                Case ISAFObjectAttributeEnum.SAFObjectAttr_MEMBERS
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     ' The bounds 42 and 2 give 43 rows of three columns: object type, linking
                     ' column and a flag. Adding a row means raising the first bound.
                     ReDim links(42, 2)
@@ -522,15 +522,15 @@ Imports Mellaria.SAF.ServFunctions
                     links(42, 1) = "IDGBREGISTER3"
                     links(42, 2) = True
                     ISAFObject_Attributes = links
-                Case ISAFObjectAttributeEnum.SAFObjectAttr_ERROR_DESCRIPTION
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     ' This returns only the text saved by IsValid, not the text stored on the
                     ' inner object.
                     ISAFObject_Attributes = mErrorDescription
-                Case ISAFObjectAttributeEnum.SAFObjectAttr_HAS_STRUCTURE_RECORDSETS
+                Case ISAFObjectAttributeEnum.saoModified
                     ISAFObject_Attributes = False
-                Case ISAFObjectAttributeEnum.SAFObjectAttr_IMPORT_IGNORE
+                Case ISAFObjectAttributeEnum.saoLocked
                     ISAFObject_Attributes = False
-                Case ISAFObjectAttributeEnum.SAFObjectAttr_FORMAT_PROVIDER_ID
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     ISAFObject_Attributes = 3049
                 Case Else
                     ISAFObject_Attributes = mData.Attributes(index)

@@ -33,79 +33,79 @@ Public Class GBRegister3Cat
             oField = .newField
             With oField
                 .Name = "ID"
-                .FType = SAFDataType.SAF_INTEGER
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrAutoInc) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrReadOnly) = True
-                .IndexType = IndexTypeEnum.SAFClustIndex
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(oField)
 
             oField = .newField
             With oField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAF_LONG
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrReadOnly) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(oField)
 
             oField = .newField
             With oField
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.SAF_CHAR
+                .FType = SAFDataType.sdtVarChar
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrInternalField) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(oField)
 
             oField = .newField
             With oField
                 .Name = "TS"
-                .FType = SAFDataType.SAF_DATETIME
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrReadOnly) = True
+                .FType = SAFDataType.sdtTimeStamp
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(oField)
 
             oField = .newField
             With oField
                 .Name = "NAME"
-                .FType = SAFDataType.SAF_CHAR
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrInternalField) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(oField)
 
             oField = .newField
             With oField
                 .Name = "DXCODE"
-                .FType = SAFDataType.SAF_CHAR
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrInternalField) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
                 ' DXCODE and CODE are unique indexes here, and SAFObjStandardParam declares the
                 ' matching unique constraints.
-                .IndexType = IndexTypeEnum.SAFUniqueIndex
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(oField)
 
             oField = .newField
             With oField
                 .Name = "CODE"
-                .FType = SAFDataType.SAF_CHAR
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrInternalField) = True
-                .IndexType = IndexTypeEnum.SAFUniqueIndex
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(oField)
 
             oField = .newField
             With oField
                 .Name = "CATEGORY"
-                .FType = SAFDataType.SAF_CHAR
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrInternalField) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(oField)
 
@@ -116,7 +116,7 @@ Public Class GBRegister3Cat
                 ' record's ID, which is bound to <?> in LinkQuery.
                 .FType = 1000 'Link
                 .LinkObject = "GBREGISTER3CATREL"
-                .LinkAttributes = LinkAttributeEnum.SAFLinkAttrCFModeSet Or LinkAttributeEnum.SAFLinkAttrColMandatory Or LinkAttributeEnum.SAFLinkAttrConstantLoadQuery
+                .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField Or LinkAttributeEnum.safLinkCascade
                 .LinkQuery = "IDGBREGISTER3CAT=<?>"
                 With .LinkProperty
                     .Name = "IDGBREGISTER3CAT"
@@ -137,7 +137,7 @@ Public Class GBRegister3Cat
             ' The generic object's own rules run first. Its error text is copied so this object's
             ' SAFObjErroredMessage attribute returns it.
             If Not mData.IsValid Then
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFObjErroredMessage))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription))
                 ISAFObject_IsValid = False
                 Exit Property
             End If
@@ -240,8 +240,8 @@ Public Class GBRegister3Cat
         ' mData.Update.
         If ErrMsg <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.SAFObjAllowUpdate) = False
-            mData.Attributes(ISAFObjectAttributeEnum.SAFObjErroredMessage) = ErrMsg
+            mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = ErrMsg
             ISAFObject_Update = False
             Exit Function
         End If
@@ -287,7 +287,7 @@ Public Class GBRegister3Cat
         ISAFObject_Requery = mData.Requery(MemberQuery, deep, LocalQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindStartFromBegin) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 
@@ -323,7 +323,7 @@ Public Class GBRegister3Cat
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                 ' The lazy attribute is set before the linked object is read from the field.
-                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjInternalLazy, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim Pos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim lo As ISAFObject = mData.Field(Left(pIndex, Pos - 1))
                 lo.Field(Mid(pIndex, Pos + 1)) = Value
@@ -386,7 +386,7 @@ Public Class GBRegister3Cat
             Select Case index
                 ' Index definitions: ID is both clustered and primary, and DXCODE and CODE each
                 ' get their own unique constraint.
-                Case ISAFObjectAttributeEnum.SAFObjStandardParam
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim oParams As ISAFParams = mSAFConnect.Parent.newISAFParams()
                     ParamsValue(oParams, "Clustered") = "ID"
                     ParamsValue(oParams, "Primary") = "ID"
@@ -397,7 +397,7 @@ Public Class GBRegister3Cat
                     ISAFObject_Attributes = oParams
                     Exit Property
 
-                Case ISAFObjectAttributeEnum.SAFObjMembers
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     'Members:
                     Dim members(4, 2) As Object
                     members(0, 0) = "GBRegister3CatRel"
@@ -418,20 +418,20 @@ Public Class GBRegister3Cat
                     ISAFObject_Attributes = members
                     Exit Property
 
-                Case ISAFObjectAttributeEnum.SAFObjErroredMessage
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     ' Returns the text set by IsValid, not the message stored on mData.
                     ISAFObject_Attributes = mErrorDescription
                     Exit Property
 
-                Case ISAFObjectAttributeEnum.SAFObjIsSearchAllowed
+                Case ISAFObjectAttributeEnum.saoModified
                     ISAFObject_Attributes = False
                     Exit Property
 
-                Case ISAFObjectAttributeEnum.SAFObjInternal
+                Case ISAFObjectAttributeEnum.saoLocked
                     ISAFObject_Attributes = False
                     Exit Property
 
-                Case ISAFObjectAttributeEnum.SAFObjTypeNumeric
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     ISAFObject_Attributes = 3019
                     Exit Property
             End Select

@@ -18,7 +18,7 @@ Public Class GBRegister3CatRel
     Get
       ' Virtual objects skip the category check and go straight to the data engine's own
       ' validation.
-      If Not CBool(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saf_object_attr_VIRTUAL)) Then
+      If Not CBool(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoUnbound)) Then
         Dim lStr As String
         Dim lID As Integer
         Dim lObject As SAFTypeLibNET.ISAFObject
@@ -37,7 +37,7 @@ Public Class GBRegister3CatRel
             If Not ServFunctions.SAFServFunctions.CheckCategory(mSAFConnect, lStr, lObject.Field("ID" & lStr), lObject.Field("ID" & lStr & "Cat")) Then
               ' Returning here skips mData.IsValid entirely, so LASTERROR reports only the
               ' category error.
-              mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFTypeLibNET.SAFLanguageEnum.saf_lang_EN, SAFTypeLibNET.SAFLanguageEnum.saf_lang_NA)
+              mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFTypeLibNET.SAFLanguageEnum.salUser, SAFTypeLibNET.SAFLanguageEnum.salSystem)
               Return False
             End If
           End If
@@ -47,7 +47,7 @@ Public Class GBRegister3CatRel
 
       IsValid = mData.IsValid
       If Not IsValid Then
-        mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saf_object_attr_LASTERROR)
+        mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription)
       End If
 
       ' With no current record, the result is True even if mData.IsValid was False, although the
@@ -91,9 +91,9 @@ Public Class GBRegister3CatRel
     lField = lFields.newField
     With lField
       .Name = "ID"
-      .FType = SAFTypeLibNET.SAFDataType.saf_type_long
-      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saf_field_attr_READONLY) = True
-      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saf_field_attr_VISIBLE) = True
+      .FType = SAFTypeLibNET.SAFDataType.sdtInteger
+      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSystem) = True
+      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
       .IndexType = 2
     End With
     lFields.Add(lField)
@@ -101,36 +101,36 @@ Public Class GBRegister3CatRel
     lField = lFields.newField
     With lField
       .Name = "SYS_FLAGS"
-      .FType = SAFTypeLibNET.SAFDataType.saf_type_bstr
-      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saf_field_attr_VISIBLE) = True
+      .FType = SAFTypeLibNET.SAFDataType.sdtText
+      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
     End With
     lFields.Add(lField)
 
     lField = lFields.newField
     With lField
       .Name = "IDGBREGISTER3CAT"
-      .FType = SAFTypeLibNET.SAFDataType.saf_type_long
-      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saf_field_attr_VISIBLE) = True
-      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saf_field_attr_SEARCHABLE) = True
-      .IndexType = SAFTypeLibNET.IndexTypeEnum.saf_indextype_CANDIDATEKEYASC
+      .FType = SAFTypeLibNET.SAFDataType.sdtInteger
+      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
+      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safUpdateCascade) = True
+      .IndexType = SAFTypeLibNET.IndexTypeEnum.indSecondary
     End With
     lFields.Add(lField)
 
     lField = lFields.newField
     With lField
       .Name = "IDGBREGISTER3"
-      .FType = SAFTypeLibNET.SAFDataType.saf_type_long
-      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saf_field_attr_VISIBLE) = True
-      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saf_field_attr_SEARCHABLE) = True
+      .FType = SAFTypeLibNET.SAFDataType.sdtInteger
+      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
+      .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safUpdateCascade) = True
     End With
     lFields.Add(lField)
 
     lField = lFields.newField
     With lField
       .Name = "GBREGISTER3CAT"
-      .FType = SAFTypeLibNET.SAFDataType.saf_type_object
+      .FType = SAFTypeLibNET.SAFDataType.sdtLink
       .LinkObject = "GBREGISTER3CAT"
-      .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.saf_link_attr_nested
+      .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.safLinkInstance
       ' The linked GBREGISTER3CAT record is looked up by its ID, with the value taken from this
       ' record's IDGBREGISTER3CAT field.
       .LinkQuery = "ID=<?>"
@@ -145,9 +145,9 @@ Public Class GBRegister3CatRel
     lField = lFields.newField
     With lField
       .Name = "GBREGISTER3"
-      .FType = SAFTypeLibNET.SAFDataType.saf_type_object
+      .FType = SAFTypeLibNET.SAFDataType.sdtLink
       .LinkObject = "GBREGISTER3"
-      .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.saf_link_attr_nested
+      .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.safLinkInstance
       ' This works the same way as the category link, using IDGBREGISTER3.
       .LinkQuery = "ID=<?>"
       With .LinkProperty
@@ -220,7 +220,7 @@ Public Class GBRegister3CatRel
     Return mData.Requery(memberQuery, deep, localQuery)
   End Function
 
-  Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.saf_find_down) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
+  Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.safFindForward) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
     Return mData.Find(vFind, direction)
   End Function
 
@@ -256,7 +256,7 @@ Public Class GBRegister3CatRel
         mData.Field(pIndex) = Value
       ElseIf InStr(1, pIndex, ".") > 0 Then
         ' Lazy write is switched on before the nested write and is never switched off here.
-        mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saf_object_attr_LAZYWRITE, True)
+        mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
         lPos = InStr(1, pIndex, ".")
         Dim lObject As SAFTypeLibNET.ISAFObject = mData.Field(Left(pIndex, lPos - 1))
         lObject.Field(Mid(pIndex, lPos + 1)) = Value
@@ -320,7 +320,7 @@ Public Class GBRegister3CatRel
 
       Select Case index
 
-        Case SAFTypeLibNET.ISAFObjectAttributeEnum.saf_object_attr_RELATIONNC
+        Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoGroupings
           ' A new params object is built on every read, so callers can change it without affecting
           ' later reads.
           lret = mSAFConnect.Parent.newISAFParams()
@@ -331,17 +331,17 @@ Public Class GBRegister3CatRel
 
           Return lret
 
-        Case SAFTypeLibNET.ISAFObjectAttributeEnum.saf_object_attr_LASTERROR
+        Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription
           Return mErrorDescription
 
         ' This object reports itself as writable whatever mData's own attribute says.
-        Case SAFTypeLibNET.ISAFObjectAttributeEnum.saf_object_attr_READONLY
+        Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoModified
           Return False
 
-        Case SAFTypeLibNET.ISAFObjectAttributeEnum.saf_object_attr_RAWQUERY
+        Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoLocked
           Return False
 
-        Case SAFTypeLibNET.ISAFObjectAttributeEnum.saf_object_attr_OBJECTVERSION
+        Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoTransactionID
           Return 3022
 
         Case Else

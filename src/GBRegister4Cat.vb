@@ -41,14 +41,14 @@ Public Class GBRegister4Cat
             If Not mData.IsValid Then
                 ' Copy the inner object's message so callers that read ERROR_DESCRIPTION from this
                 ' object see why validation failed.
-                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sbpERROR_DESCRIPTION)
+                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
             ' With no current record there is nothing to check, so the object counts as valid.
             If mData.EOF Then Return True
             ' A null and an empty Code are both rejected.
             If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFTypeLibNET.SAFLanguageEnum.saflCurrent, SAFTypeLibNET.SAFLanguageEnum.saflDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFTypeLibNET.SAFLanguageEnum.saflCurrent, SAFTypeLibNET.SAFLanguageEnum.saflDefault)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFTypeLibNET.SAFLanguageEnum.salUser, SAFTypeLibNET.SAFLanguageEnum.salSystem) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFTypeLibNET.SAFLanguageEnum.salUser, SAFTypeLibNET.SAFLanguageEnum.salSystem)
                 Return False
             End If
             ' Drops the last three characters of the type name: "GBRegister4Cat" (14 characters)
@@ -65,10 +65,10 @@ Public Class GBRegister4Cat
                                        "where B.Category=N'" & Replace(Trim$(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
                                        "      and A.ID in (select ID" & TableName & " from " & TableName & "CatRel where ID" & TableName & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
                                        "group by A.ID" & TableName & ", B.Category" & vbCrLf & _
-                                       "having Count(*)>1", "", "", "", SAFTypeLibNET.SAFRecordSetType.sbrReadOnly)
+                                       "having Count(*)>1", "", "", "", SAFTypeLibNET.SAFRecordSetType.srtForwardOnly)
                 ' Any returned row is a name clash, so one row is enough, hence "top 1".
                 If Not lQueryName.EOF Then
-                    mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFTypeLibNET.SAFLanguageEnum.saflCurrent, SAFTypeLibNET.SAFLanguageEnum.saflDefault) & " " & mSAFConnect.Parent.Translate("Err_CatRel", SAFTypeLibNET.SAFLanguageEnum.saflCurrent, SAFTypeLibNET.SAFLanguageEnum.saflDefault)
+                    mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFTypeLibNET.SAFLanguageEnum.salUser, SAFTypeLibNET.SAFLanguageEnum.salSystem) & " " & mSAFConnect.Parent.Translate("Err_CatRel", SAFTypeLibNET.SAFLanguageEnum.salUser, SAFTypeLibNET.SAFLanguageEnum.salSystem)
                     Return False
                 End If
             End If
@@ -107,81 +107,81 @@ Public Class GBRegister4Cat
         field = Fields.newField
         With field
             .Name = "ID"
-            .FType = SAFTypeLibNET.SAFDataType.saftLong
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfID) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfMANDATORY) = True  ' Mandatory and ID (Primary)
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.sbiPRIMARY
+            .FType = SAFTypeLibNET.SAFDataType.sdtInteger
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSystem) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True  ' Mandatory and ID (Primary)
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.indUnique
         End With
         Fields.Add(field)
         field = Fields.newField
         With field
             .Name = "SYS_FLAGS"
-            .FType = SAFTypeLibNET.SAFDataType.saftInteger
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfMANDATORY) = True  ' Mandatory
+            .FType = SAFTypeLibNET.SAFDataType.sdtText
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True  ' Mandatory
         End With
         Fields.Add(field)
         field = Fields.newField
         With field
             .Name = "RECORD_STATE"
-            .FType = SAFTypeLibNET.SAFDataType.saftString
+            .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
             .Size = 1
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfMANDATORY_IMPORT) = True ' Mandatory and editable during import
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True ' Mandatory and editable during import
         End With
         Fields.Add(field)
         field = Fields.newField
         With field
             .Name = "TS"
-            .FType = SAFTypeLibNET.SAFDataType.saftDate
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfMANDATORY) = True  ' Mandatory
+            .FType = SAFTypeLibNET.SAFDataType.sdtTimeStamp
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True  ' Mandatory
         End With
         Fields.Add(field)
         field = Fields.newField
         With field
             .Name = "NAME"
-            .FType = SAFTypeLibNET.SAFDataType.saftString
+            .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfUPDATABLE) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfMANDATORY_IMPORT) = True ' Updatable and mandatory
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True ' Updatable and mandatory
         End With
         Fields.Add(field)
         field = Fields.newField
         With field
             .Name = "DXCODE"
-            .FType = SAFTypeLibNET.SAFDataType.saftString
+            .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfUPDATABLE) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfMANDATORY_IMPORT) = True ' Updatable and mandatory
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True ' Updatable and mandatory
             ' Keep in step with U_GBRegister4Cat_DXCODE in the special fields attribute.
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.sbiUNIQUE   ' Unique
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.indDunique   ' Unique
         End With
         Fields.Add(field)
         field = Fields.newField
         With field
             .Name = "CODE"
-            .FType = SAFTypeLibNET.SAFDataType.saftString
+            .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfUPDATABLE) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfMANDATORY_IMPORT) = True ' Updatable and mandatory
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True ' Updatable and mandatory
             ' Keep in step with U_GBRegister4Cat_CODE in the special fields attribute.
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.sbiUNIQUE   ' Unique
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.indDunique   ' Unique
         End With
         Fields.Add(field)
         field = Fields.newField
         With field
             .Name = "CATEGORY"
-            .FType = SAFTypeLibNET.SAFDataType.saftString
+            .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfUPDATABLE) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sbfMANDATORY_IMPORT) = True ' Updatable and mandatory
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True ' Updatable and mandatory
         End With
         Fields.Add(field)
         field = Fields.newField
         With field
             .Name = "GBREGISTER4CATREL"
-            .FType = SAFTypeLibNET.SAFDataType.saftLinkTable
+            .FType = SAFTypeLibNET.SAFDataType.sdtObject
             .LinkObject = "GBREGISTER4CATREL"
             ' Adding the flags combines them only while each enum value is a distinct bit.
-            .LinkAttributes = CLng(SAFTypeLibNET.LinkAttributeEnum.sblClustered + SAFTypeLibNET.LinkAttributeEnum.sblDescending + SAFTypeLibNET.LinkAttributeEnum.sblFixed) ' Updatable, mandatory, clustered and descending on cluster
+            .LinkAttributes = CLng(SAFTypeLibNET.LinkAttributeEnum.safLinkToMember + SAFTypeLibNET.LinkAttributeEnum.safLinkedField + SAFTypeLibNET.LinkAttributeEnum.safLinkCascade) ' Updatable, mandatory, clustered and descending on cluster
             .LinkQuery = "IDGBREGISTER4CAT=<?>"
             ' Maps the child column IDGBREGISTER4CAT to this record's ID, which the <?> in
             ' LinkQuery refers to.
@@ -235,8 +235,8 @@ Public Class GBRegister4Cat
             ' The pending edit is discarded, so the caller's changes are lost when a conflict is
             ' found.
             ISAFObject_CancelUpdate()
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sbpUPDATING) = False  ' Force attribute Updating to False (because it is true after CancelUpdate for UI)
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sbpERROR_DESCRIPTION) = lcUnique  ' This optional has to be used by client to show errors
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoItemBlocked) = False  ' Force attribute Updating to False (because it is true after CancelUpdate for UI)
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription) = lcUnique  ' This optional has to be used by client to show errors
             Return False
         End If
         lReply = mData.Update
@@ -291,7 +291,7 @@ Public Class GBRegister4Cat
     End Function
 
     ' ================================ ISAFObject_Find =================================
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.sbdFromStart) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.safFindForward) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -334,7 +334,7 @@ Public Class GBRegister4Cat
                 ' This is for compatibility with VB VARIANT language
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                     ' Object path - first set set readonly Off
-                    mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sbpREADONLY, True)
+                    mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                     ' Splits at the first dot only. For "Rel.Name", i = 4, so the field "Rel" must
                     ' hold an ISAFObject and "Name" is set on it. Any further dots are handled by
                     ' that object's own Field setter.
@@ -411,7 +411,7 @@ Public Class GBRegister4Cat
             Select Case index
                 ' Index names and fields here must match the ID, DXCODE and CODE definitions in
                 ' InitFields.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.sbpSPECIAL_FIELDS
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoGroupings
                     params = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(params, "Clustered") = "ID"
                     SAFServFunctions.ParamsValue(params, "Primary") = "ID"
@@ -420,7 +420,7 @@ Public Class GBRegister4Cat
                     SAFServFunctions.ParamsValue(params, "U_GBRegister4Cat_CODE", "Unique") = True
                     SAFServFunctions.ParamsValue(params, "U_GBRegister4Cat_CODE", "Field_1") = "CODE"
                     Return params
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.sbpPARENT_OBJECTS
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossLinks
                     ' Bounds are inclusive, giving five rows of three columns: related object,
                     ' linking column and flag. A new relation needs the first bound raised as well
                     ' as a new row.
@@ -441,13 +441,13 @@ Public Class GBRegister4Cat
                     RelList(4, 1) = "IDGBREGISTER4CAT"
                     RelList(4, 2) = False
                     Return RelList
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.sbpERROR_DESCRIPTION
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.sbpFORCE_INSERT
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoModified
                     Return False
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.sbpEXPLICIT_FIELDS_CHANGE
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoLocked
                     Return False
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.sbpCONTEXT_MENUELIST
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoTransactionID
                     Return 3013 ' CM_SEPARATOR = 1000L;  CM_NEW_RECORD = 1001L;  CM_MODIFY_RECORD = 1002L;  CM_CLONE_RECORD = 1004L;  CM_DELETE_RECORD = 1008L;  CM_EXIT = 1010L;  CM_DELETE_TABLE = 1108L;  CM_BACKUP_TABLE = 1109L;  CM_CHECK_TABLE = 1110L;  CM_OPEN_NEW_TABLE = 1112L;  CM_OPEN_CURRENT_TABLE = 1113L;  CM_RECALCULATE_SUMS = 1118L;  CM_DESIGNER_CHANGE_STRUCTURE = 1114L;  CM_DESIGNER_GENERATE_ANNOTATIONS = 1115L;  CM_DESIGNER_GENERATE_TRANSACTIONS = 1116L;  CM_DESIGNER_GENERATE_TRANSLATIONS = 1117L
                 ' Every attribute not handled above comes from the shared data object.
                 Case Else

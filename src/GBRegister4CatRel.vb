@@ -26,7 +26,7 @@ Public Class GBRegister4CatRel
             Dim result As Boolean
             ' When the shared object already flags a data error, the category check is skipped and
             ' validation goes straight to mData.
-            If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.smpAttrDataError)) Then
+            If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.saoUnbound)) Then
                 ' The host table name comes from SAFType with its last six characters dropped:
                 ' "GBRegister4CatRel" is 17 characters, so this leaves "GBRegister4". The field
                 ' names checked below are built from it, so renaming SAFType changes which fields
@@ -42,13 +42,13 @@ Public Class GBRegister4CatRel
                         CInt(.Field("ID" & hostTable & "Cat"))) Then
                         ' Returning here skips mData.IsValid, and the EOF shortcut below, so a
                         ' category failure is reported even at EOF.
-                        mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.SaflangSQL, SAFLanguageEnum.SAFLangVB)
+                        mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                         Return False
                     End If
                 End With
             End If
             result = mData.IsValid()
-            If Not result Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.smpAttrErrorDescription)
+            If Not result Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
             ' At EOF this returns True even if mData.IsValid failed. mErrorDescription may still
             ' hold that failure's text.
             If mData.EOF Then Return True
@@ -84,46 +84,46 @@ Public Class GBRegister4CatRel
             lField = .newField
             With lField
                 .Name = "ID"
-                .FType = SAFDataType.SAFTypeInteger
-                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFDefaultValue) = True
-                .IndexType = IndexTypeEnum.SAFPrimary
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(lField)
 
             lField = .newField
             With lField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAFTypeAnsiString
-                .Attributes(ISAFFieldAttributeEnum.SAFDefaultValue) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(lField)
 
             lField = .newField
             With lField
                 .Name = "IDGBREGISTER4CAT"
-                .FType = SAFDataType.SAFTypeInteger
-                .Attributes(ISAFFieldAttributeEnum.SAFDefaultValue) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFTableDefault) = True
-                .IndexType = IndexTypeEnum.SAFForeign
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
+                .IndexType = IndexTypeEnum.indSecondary
             End With
             .Add(lField)
 
             lField = .newField
             With lField
                 .Name = "IDGBREGISTER4"
-                .FType = SAFDataType.SAFTypeInteger
-                .Attributes(ISAFFieldAttributeEnum.SAFDefaultValue) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFTableDefault) = True
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
             End With
             .Add(lField)
 
             lField = .newField
             With lField
                 .Name = "GBREGISTER4CAT"
-                .FType = SAFDataType.SAFTypeLink
+                .FType = SAFDataType.sdtLink
                 .LinkObject = "GBREGISTER4CAT"
-                .LinkAttributes = LinkAttributeEnum.SAFLinkForeign
+                .LinkAttributes = LinkAttributeEnum.safLinkInstance
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -137,9 +137,9 @@ Public Class GBRegister4CatRel
             lField = .newField
             With lField
                 .Name = "GBREGISTER4"
-                .FType = SAFDataType.SAFTypeLink
+                .FType = SAFDataType.sdtLink
                 .LinkObject = "GBREGISTER4"
-                .LinkAttributes = LinkAttributeEnum.SAFLinkForeign
+                .LinkAttributes = LinkAttributeEnum.safLinkInstance
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -210,7 +210,7 @@ Public Class GBRegister4CatRel
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindForward) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.safFindForward) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -245,7 +245,7 @@ Public Class GBRegister4CatRel
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 ' On-demand data is switched on before the link field is read, so the linked
                 ' object can be fetched for the nested assignment.
-                mData.let_Attributes(ISAFObjectAttributeEnum.smpAttrGetOnDemandData, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim lSepIndex As Integer = InStr(1, pIndex, ".")
                 ' Split at the first dot. For "GBREGISTER4.X" the dot is at position 12, so link
                 ' field "GBREGISTER4" gets "X" set. Any further dots stay in the remainder and are
@@ -312,20 +312,20 @@ Public Class GBRegister4CatRel
             Select Case index
                 ' A new params object is built on every read. It clusters on IDGBRegister4, uses
                 ' ID as primary key, and indexes IDGBREGISTER4CAT.
-                Case ISAFObjectAttributeEnum.smpAttrClusteringParams
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim params As ISAFParams = mSAFConnect.Parent.newISAFParams
                     ParamsValue(params, "Clustered") = "IDGBRegister4"
                     ParamsValue(params, "Primary") = "ID"
                     ParamsValue(params, "I_GBRegister4CatRel_IDGBREGISTER4CAT", "Field_1") = "IDGBREGISTER4CAT"
                     Attributes = params
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.smpAttrErrorDescription
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription
                     ' This is served from this object rather than mData, so the category error set
                     ' in IsValid is visible to callers.
                     Attributes = mErrorDescription
                 ' These two attributes always report False here, whatever mData holds.
-                Case ISAFObjectAttributeEnum.smpObjInTransaction
+                Case ISAFObjectAttributeEnum.saoModified
                     Return False
-                Case ISAFObjectAttributeEnum.smpObjReadOnly
+                Case ISAFObjectAttributeEnum.saoLocked
                     Return False
                 Case Else
                     Attributes = mData.Attributes(index)

@@ -34,7 +34,7 @@ Public Class GBRegister5
             If Not mData.IsValid Then
                 ' The inner object's message is copied so that saErrorDescription on this object
                 ' returns it.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
             ' An empty set has no current record, so there is no code to check.
@@ -68,7 +68,7 @@ Public Class GBRegister5
         ' The log entry is written once for the target record, not once per merged ID. It is
         ' written even when no record was merged, and only when auditing for this register is set
         ' to saUpdate.
-        If mSAFConnect.GetAudit(0, "REGISTER", SAFType) = SAFLogActionEnum.saUpdate Then
+        If mSAFConnect.GetAudit(0, "REGISTER", SAFType) = AuditActionEnum.sfAudEdit Then
             Dim auditData As ISAFObject
 
             ' CInt turns TargetID into a number before it is joined into the SQL text. A
@@ -76,7 +76,7 @@ Public Class GBRegister5
             auditData = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CInt(ParamsValue(params, "TargetID")))
             ' If the target row no longer exists, nothing is logged.
             If Not auditData.EOF Then
-                mSAFConnect.WriteLog(LogActionEnum.saUpdate, SAFType, ParamsValue(params, "TargetID"), SAFType & " Aggregated/Updated", auditData.Field("Code"))
+                mSAFConnect.WriteLog(LogActionEnum.sloUpdate, SAFType, ParamsValue(params, "TargetID"), SAFType & " Aggregated/Updated", auditData.Field("Code"))
             End If
             auditData = Nothing
         End If
@@ -111,88 +111,88 @@ Public Class GBRegister5
             fld = .newField
             With fld
                 .Name = "ID"
-                .FType = SAFDataType.saInteger
-                .Attributes(ISAFFieldAttributeEnum.saPrimaryKey) = True
-                .Attributes(ISAFFieldAttributeEnum.saBidirectional) = True
-                .IndexType = IndexTypeEnum.saIndexDuplicate
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(fld)
 
             fld = .newField()
             With fld
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.saDouble
-                .Attributes(ISAFFieldAttributeEnum.saBidirectional) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(fld)
 
             fld = .newField()
             With fld
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.saText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.saSystemField) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
 
             fld = .newField()
             With fld
                 .Name = "TS"
-                .FType = SAFDataType.saDateTime
-                .Attributes(ISAFFieldAttributeEnum.saBidirectional) = True
+                .FType = SAFDataType.sdtTimeStamp
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(fld)
 
             fld = .newField()
             With fld
                 .Name = "NAME"
-                .FType = SAFDataType.saText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saNotEmpty) = True
-                .Attributes(ISAFFieldAttributeEnum.saSystemField) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
 
             fld = .newField()
             With fld
                 .Name = "EXPORTCODE"
-                .FType = SAFDataType.saText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saNotEmpty) = True
-                .Attributes(ISAFFieldAttributeEnum.saSystemField) = True
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
 
             fld = .newField()
             With fld
                 .Name = "DXCODE"
-                .FType = SAFDataType.saText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saNotEmpty) = True
-                .Attributes(ISAFFieldAttributeEnum.saSystemField) = True
-                .IndexType = IndexTypeEnum.saIndexUnique
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(fld)
 
             fld = .newField()
             With fld
                 .Name = "CODE"
-                .FType = SAFDataType.saText
+                .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saNotEmpty) = True
-                .Attributes(ISAFFieldAttributeEnum.saSystemField) = True
-                .IndexType = IndexTypeEnum.saIndexUnique
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+                .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(fld)
 
             fld = .newField()
             With fld
                 .Name = "GBREGISTER5CATREL"
-                .FType = SAFDataType.saArrayOfObjects
+                .FType = SAFDataType.sdtObject
                 .LinkObject = "GBREGISTER5CATREL"
                 ' With cascade update, the linked GBREGISTER5CATREL rows follow changes to this
                 ' record.
-                .LinkAttributes = LinkAttributeEnum.saLinkProperties + LinkAttributeEnum.saUpdateCascade
+                .LinkAttributes = LinkAttributeEnum.safLinkToMember + LinkAttributeEnum.safLinkedField
                 ' The placeholder takes the value named by the link property, which is this
                 ' record's ID.
                 .LinkQuery = "IDGBREGISTER5=<?>"
@@ -260,8 +260,8 @@ Public Class GBRegister5
             ' Cancelling discards the pending edit, including TS and any codes generated above.
             ' The invalid flag and message are set after it, and mData.Update is never reached.
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.saValid) = False
-            mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = UniqueFields
+            mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = UniqueFields
             Return False
         End If
 
@@ -345,7 +345,7 @@ Public Class GBRegister5
                 ' split is at the first dot only, so "A.B.C" passes "B.C" on to that object.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                     ' The flag is set on this object's data, not on the child object.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.saSetFieldByNumber, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                     Dim cc As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim Obj As ISAFObject = mData.Field(Left(pIndex, cc - 1))
                     Obj.Field(Mid(pIndex, cc + 1)) = value
@@ -410,7 +410,7 @@ Public Class GBRegister5
             Select Case index
                 ' A new params object is built on each read. The unique constraints listed here
                 ' must match the saIndexUnique fields on DXCODE and CODE in InitFields.
-                Case ISAFObjectAttributeEnum.saClusteredObject
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim prms As SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
                     ParamsValue(prms, "Clustered") = "ID"
                     ParamsValue(prms, "Primary") = "ID"
@@ -419,7 +419,7 @@ Public Class GBRegister5
                     ParamsValue(prms, "U_GBRegister5_CODE", "Unique") = True
                     ParamsValue(prms, "U_GBRegister5_CODE", "Field_1") = "CODE"
                     Return prms
-                Case ISAFObjectAttributeEnum.saRestoreRefConstraints
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     ' The bounds (42, 2) give 43 rows of table, column and flag. Change the first
                     ' bound whenever a row is added or removed. A table can appear more than once
                     ' with different columns, as CADocRow and BPGLedgerRow do.
@@ -555,13 +555,13 @@ Public Class GBRegister5
                     rc(42, 2) = True
                     Return rc
                 ' This returns the text kept by IsValid, not the description held by mData.
-                Case ISAFObjectAttributeEnum.saErrorDescription
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.saMasterForm
+                Case ISAFObjectAttributeEnum.saoModified
                     Return False
-                Case ISAFObjectAttributeEnum.saReport
+                Case ISAFObjectAttributeEnum.saoLocked
                     Return False
-                Case ISAFObjectAttributeEnum.saDataVersion
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     Return 3002
                 Case Else
                     Return mData.Attributes(index)

@@ -29,7 +29,7 @@ Public Class GBRegister5Cat
             ' The generic checks on mData run first. Its error text is copied so callers read it
             ' through this object's attributes.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
             ' With no current record there are no fields to check, so the object counts as valid.
@@ -37,7 +37,7 @@ Public Class GBRegister5Cat
             ' Null and empty Code both fail. Under Option Compare Text only an empty string equals
             ' "".
             If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFUserLang, SAFLanguageEnum.SAFDefaultLang) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFUserLang, SAFLanguageEnum.SAFDefaultLang)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                 Return False
             End If
 
@@ -56,10 +56,10 @@ Public Class GBRegister5Cat
                                            "from " & Radix & "CatRel A with (nolock) inner join " & Radix & "Cat B with (nolock) on A.ID" & Radix & "Cat=B.ID" & vbCrLf & _
                                            "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
                                            "      and A.ID in (select ID" & Radix & " from " & Radix & "CatRel where ID" & Radix & "Cat=" & CStr(mData.Field("ID")) & ")" & _
-                                           vbCrLf & "group by A.ID" & Radix & ", B.Category" & vbCrLf & "having Count(*)>1", "", "", "", SAFRecordSetType.SAFForwardOnly)
+                                           vbCrLf & "group by A.ID" & Radix & ", B.Category" & vbCrLf & "having Count(*)>1", "", "", "", SAFRecordSetType.srtForwardOnly)
                 ' One such row is enough to reject the record.
                 If Not pRS.EOF() Then
-                    mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFLanguageEnum.SAFUserLang, SAFLanguageEnum.SAFDefaultLang) & " " & mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.SAFUserLang, SAFLanguageEnum.SAFDefaultLang)
+                    mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & " " & mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                     Return False
                 End If
             End If
@@ -90,86 +90,86 @@ Public Class GBRegister5Cat
         Dim mField As Mellaria.SAF.SAFTypeLibNET.ISAFField = mFields.newField
         With mField
             .Name = "ID"
-            .FType = SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldKeyField) = True
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldNonUpdatable) = True
+            .FType = SAFDataType.sdtInteger
+            .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             ' The index types on ID, DXCODE and CODE must match the definitions returned for
             ' ISAFObjectParams.
-            .IndexType = IndexTypeEnum.IndexTypeClustered
+            .IndexType = IndexTypeEnum.indUnique
         End With
         mFields.Add(mField)
 
         mField = mFields.newField
         With mField
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldNonUpdatable) = True
+            .FType = SAFDataType.sdtText
+            .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
         End With
         mFields.Add(mField)
 
         mField = mFields.newField
         With mField
             .Name = "RECORD_STATE"
-            .FType = SAFDataType.SAFString
+            .FType = SAFDataType.sdtVarChar
             .Size = 1
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldSystemField) = True
+            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         mFields.Add(mField)
 
         mField = mFields.newField
         With mField
             .Name = "TS"
-            .FType = SAFDataType.SAFDate
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldNonUpdatable) = True
+            .FType = SAFDataType.sdtTimeStamp
+            .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
         End With
         mFields.Add(mField)
 
         mField = mFields.newField
         With mField
             .Name = "NAME"
-            .FType = SAFDataType.SAFString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldNonNull) = True
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldSystemField) = True
+            .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         mFields.Add(mField)
 
         mField = mFields.newField
         With mField
             .Name = "DXCODE"
-            .FType = SAFDataType.SAFString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldNonNull) = True
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldSystemField) = True
-            .IndexType = IndexTypeEnum.IndexTypeUnique
+            .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .IndexType = IndexTypeEnum.indDunique
         End With
         mFields.Add(mField)
 
         mField = mFields.newField
         With mField
             .Name = "CODE"
-            .FType = SAFDataType.SAFString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldNonNull) = True
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldSystemField) = True
-            .IndexType = IndexTypeEnum.IndexTypeUnique
+            .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .IndexType = IndexTypeEnum.indDunique
         End With
         mFields.Add(mField)
 
         mField = mFields.newField
         With mField
             .Name = "CATEGORY"
-            .FType = SAFDataType.SAFString
+            .FType = SAFDataType.sdtVarChar
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldNonNull) = True
-            .Attributes(ISAFFieldAttributeEnum.ISAFFieldSystemField) = True
+            .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         mFields.Add(mField)
 
         mField = mFields.newField
         With mField
             .Name = "GBREGISTER5CATREL"
-            .FType = SAFDataType.SAFObject
+            .FType = SAFDataType.sdtObject
             .LinkObject = "GBREGISTER5CATREL"
             .LinkAttributes = 8195
             ' The link property pairs the child column IDGBREGISTER5CAT with this record's ID, the
@@ -221,8 +221,8 @@ Public Class GBRegister5Cat
             ' Cancelling discards the DXCode, TS and flag edits made above. The message is stored
             ' on mData's attributes, not in mErrorDescription.
             CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectValidated) = False
-            mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectErrorDescription) = message
+            mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = message
             Update = False
             Exit Function
         End If
@@ -263,7 +263,7 @@ Public Class GBRegister5Cat
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -300,7 +300,7 @@ Public Class GBRegister5Cat
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                     ' Auto-load is turned on so the linked object in the first segment can be
                     ' fetched before it is written to.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.ISAFObjectEnableAutoLoad, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                     mPtr = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim pObject As Mellaria.SAF.SAFTypeLibNET.ISAFObject
                     pObject = mData.Field(Left(pIndex, mPtr - 1))
@@ -310,14 +310,6 @@ Public Class GBRegister5Cat
                 End If
             End If
         End Set
-    End Property
-    Private Property ISAFObject_Property(ByVal pIndex As String) As Object Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Property
-        Set(ByVal value As Object)
-            mData.Property(pIndex) = value
-        End Set
-        Get
-            Return mData.Property(pIndex)
-        End Get
     End Property
 
     Private Property Order() As String Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Order
@@ -374,7 +366,7 @@ Public Class GBRegister5Cat
         End Set
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.ISAFObjectParams
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim res As Mellaria.SAF.SAFParamsTypeLib.ISAFParams
                     res = mSAFConnect.Parent.newISAFParams()
                     ' Index definitions reported to the framework. They must stay in line with the
@@ -390,7 +382,7 @@ Public Class GBRegister5Cat
                     ParamsValue(res, "U_GBRegister5Cat_CODE", "Field_1") = "CODE"
 
                     Return res
-                Case ISAFObjectAttributeEnum.ISAFObjectChildren
+                Case ISAFObjectAttributeEnum.saoCrossLinks
                     ' The bounds are upper bounds, so this is 5 rows by 3 columns. Each row holds
                     ' a dependent type, its foreign key column and False. A new dependent needs a
                     ' larger first bound.
@@ -412,15 +404,15 @@ Public Class GBRegister5Cat
                     vlist(4, 2) = False
 
                     Return vlist
-                Case ISAFObjectAttributeEnum.ISAFObjectErrorDescription
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.ISAFObjectAutoLoad
+                Case ISAFObjectAttributeEnum.saoModified
                     ' These attributes return fixed values and never read mData, whatever was set
                     ' on it, including the auto-load flag set in the Field setter.
                     Return False
-                Case ISAFObjectAttributeEnum.ISAFObjectCacheable
+                Case ISAFObjectAttributeEnum.saoLocked
                     Return False
-                Case ISAFObjectAttributeEnum.ISAFObjectObjects
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     Return 3013
             End Select
             Return mData.Attributes(index)

@@ -49,9 +49,9 @@ Partial Public Class GBRegister5CatRel
 
             ' The category check runs only when there is a current record. At EOF there are no
             ' field values to test.
-            If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.saEOF)) Then
+            If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.saoUnbound)) Then
                 'CONTROLLO LE CATEGORIE
-                Dim mPrefix As String = Left(SAFType, Len(SAFType) - 6)
+                Dim mPrefix As String = Left(ISAFObject_SAFType, Len(ISAFObject_SAFType) - 6)
                 With mData
                     ' A zero in either ID skips the category check, and the framework
                     ' validation below decides alone. With a SAFType of "GBRegister5CatRel",
@@ -62,7 +62,7 @@ Partial Public Class GBRegister5CatRel
                             ' The text goes to mErrorDescription, which callers read back
                             ' through the saScriptError attribute. Returning here skips the
                             ' framework validation.
-                            mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.SAFL_ENG, SAFLanguageEnum.SAFL_ITA)
+                            mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                             Return False
                         End If
                     End If
@@ -73,7 +73,7 @@ Partial Public Class GBRegister5CatRel
 
                 ISAFObject_IsValid = .IsValid
                 If ISAFObject_IsValid = False Then
-                    mErrorDescription = .Attributes(ISAFObjectAttributeEnum.saScriptError)
+                    mErrorDescription = .Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 End If
 
                 ' Having no current record counts as valid, whatever the framework reported
@@ -120,18 +120,18 @@ Partial Public Class GBRegister5CatRel
             mField = .newField()
             With mField
                 .Name = "ID"
-                .FType = SAFDataType.SAFIntAutoInc
-                .Attributes(ISAFFieldAttributeEnum.saPrimaryKey) = True
-                .Attributes(ISAFFieldAttributeEnum.saComplex) = True
-                .IndexType = IndexTypeEnum.HASHKEY
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(mField)
 
             mField = .newField()
             With mField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAFLongInt
-                .Attributes(ISAFFieldAttributeEnum.saComplex) = True
+                .FType = SAFDataType.sdtText
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(mField)
 
@@ -140,10 +140,10 @@ Partial Public Class GBRegister5CatRel
                 ' This is the category side of the link. Its PREHASHING index corresponds to
                 ' I_GBRegister5CatRel_IDGBREGISTER5CAT reported by the saFields attribute.
                 .Name = "IDGBREGISTER5CAT"
-                .FType = SAFDataType.SAFIntAutoInc
-                .Attributes(ISAFFieldAttributeEnum.saComplex) = True
-                .Attributes(ISAFFieldAttributeEnum.saKey) = True
-                .IndexType = IndexTypeEnum.PREHASHING
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
+                .IndexType = IndexTypeEnum.indSecondary
             End With
             .Add(mField)
 
@@ -152,20 +152,20 @@ Partial Public Class GBRegister5CatRel
                 ' This is the entry side of the link. It has no index type here because the
                 ' saFields attribute declares it as the clustered key.
                 .Name = "IDGBREGISTER5"
-                .FType = SAFDataType.SAFIntAutoInc
-                .Attributes(ISAFFieldAttributeEnum.saComplex) = True
-                .Attributes(ISAFFieldAttributeEnum.saKey) = True
+                .FType = SAFDataType.sdtInteger
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
+                .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
             End With
             .Add(mField)
 
             mField = .newField()
             With mField
                 .Name = "GBREGISTER5CAT"
-                .FType = SAFDataType.SAFObject
+                .FType = SAFDataType.sdtLink
                 ' The linked category is fetched by ID. The LinkProperty below pairs its ID
                 ' with this record's IDGBREGISTER5CAT.
                 .LinkObject = "GBREGISTER5CAT"
-                .LinkAttributes = LinkAttributeEnum.UPDATEOPTION Or LinkAttributeEnum.IMMEDIATE
+                .LinkAttributes = LinkAttributeEnum.safLinkInstance
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -177,11 +177,11 @@ Partial Public Class GBRegister5CatRel
             mField = .newField()
             With mField
                 .Name = "GBREGISTER5"
-                .FType = SAFDataType.SAFObject
+                .FType = SAFDataType.sdtLink
                 ' The same pattern is used for the linked entry, matched through
                 ' IDGBREGISTER5.
                 .LinkObject = "GBREGISTER5"
-                .LinkAttributes = LinkAttributeEnum.UPDATEOPTION Or LinkAttributeEnum.IMMEDIATE
+                .LinkAttributes = LinkAttributeEnum.safLinkInstance
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -256,7 +256,7 @@ Partial Public Class GBRegister5CatRel
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFSEARCHFORWARD) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 
@@ -300,7 +300,7 @@ Partial Public Class GBRegister5CatRel
                 ' to that object's own Field. Deeper paths are therefore resolved one level at
                 ' a time.
                 If InStr(1, pIndex, ".") > 0 Then
-                    mData.let_Attributes(ISAFObjectAttributeEnum.saFastFill, True) 'NON DEVO CONTROLLARLO
+                    mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True) 'NON DEVO CONTROLLARLO
                     Dim m As Integer = InStr(1, pIndex, ".")
                     'Ricerco l'oggetto 
                     With CType(mData.Field(Left(pIndex, m - 1)), ISAFObject)
@@ -374,25 +374,25 @@ Partial Public Class GBRegister5CatRel
                 ' the primary key is ID, and one secondary index covers IDGBREGISTER5CAT. It
                 ' must stay in step with the keys declared in InitFields. A new set is built
                 ' on every read.
-                Case ISAFObjectAttributeEnum.saFields
+                Case ISAFObjectAttributeEnum.saoGroupings
                     Dim mInfos As ISAFParams = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(mInfos, {"Clustered"}) = "IDGBRegister5"
                     SAFServFunctions.ParamsValue(mInfos, {"Primary"}) = "ID"
                     SAFServFunctions.ParamsValue(mInfos, {"I_GBRegister5CatRel_IDGBREGISTER5CAT", "Field_1"}) = "IDGBREGISTER5CAT"
                     ISAFObject_Attributes = mInfos
 
-                Case ISAFObjectAttributeEnum.saScriptError
+                Case ISAFObjectAttributeEnum.saoErrorDescription
                     ISAFObject_Attributes = mErrorDescription
 
                 ' Logging and security are always reported off for this object, and mData is
                 ' not asked.
-                Case ISAFObjectAttributeEnum.saLOG
+                Case ISAFObjectAttributeEnum.saoModified
                     ISAFObject_Attributes = False
 
-                Case ISAFObjectAttributeEnum.saSecurity
+                Case ISAFObjectAttributeEnum.saoLocked
                     ISAFObject_Attributes = False
 
-                Case ISAFObjectAttributeEnum.saCreationDate
+                Case ISAFObjectAttributeEnum.saoTransactionID
                     ISAFObject_Attributes = 3024
 
                 ' Every attribute not answered above is read from the framework object.
