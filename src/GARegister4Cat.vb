@@ -269,7 +269,7 @@ Public Class GARegister4Cat
         End Get
         Set(ByVal value As Object)
             ' Non-string object references are assigned through Field. Plain values, including
-            ' strings, go through LetField.
+            ' strings, go through let_Field.
             If IsReference(value) AndAlso Not (TypeOf value Is String) Then
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".") > 0 Then

@@ -59,10 +59,11 @@ Namespace Mellaria.SAF.ServFunctions
                 If Not grouping.Key.StartsWith("U_", StringComparison.OrdinalIgnoreCase) OrElse Not CBool(grouping.ParamsValue("Unique")) Then Continue For
                 Dim names As New List(Of String), values As New List(Of Object) From {data.Field("ID")}
                 Dim sql As String = "SELECT COUNT(*) FROM " & CType(data, SAFRecordset).TableName & " WHERE ID IS NOT @p0"
-                Do While grouping.ParamsValue("Field_" & (names.Count + 1)) IsNot Nothing
-                    names.Add(grouping.ParamsValue("Field_" & (names.Count + 1)))
-                    values.Add(data.Field(names(names.Count - 1)))
-                    sql &= " AND " & names(names.Count - 1) & "=@p" & names.Count
+                Do While grouping.ParamsValue("Field_" & values.Count) IsNot Nothing
+                    Dim name As String = grouping.ParamsValue("Field_" & values.Count)
+                    sql &= " AND " & name & "=@p" & values.Count
+                    names.Add(name)
+                    values.Add(data.Field(name))
                 Loop
                 If CLng(conn.Scalar(sql, values.ToArray())) > 0 Then clashes.Add(String.Join(", ", names))
             Next
