@@ -17,7 +17,7 @@ Namespace Mellaria.SAF.Host
     Public Class SAFConnection
         Implements ISAFConnect, IDisposable
 
-        Friend ReadOnly Db As SqliteConnection
+        Private ReadOnly Db As SqliteConnection
         Private ReadOnly mServer As SAFServer
         Private ReadOnly mUserOptions As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
 

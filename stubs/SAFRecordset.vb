@@ -170,7 +170,6 @@ Namespace Mellaria.SAF.Host
 
         Public Function Update() As Boolean Implements ISAFObject.Update
             If mEdit Is Nothing Then Return True
-            CheckWritable()
             Dim names As New List(Of String), values As New List(Of Object)
             For Each f As SAFField In mFields.Stored
                 If f.Name.Equals("ID", StringComparison.OrdinalIgnoreCase) Then Continue For
