@@ -24,7 +24,7 @@ Public Class GARegister1
   Private mParent As ISAFObject
   ''' <summary>
   ''' Returned by the saoErrorDescription attribute getter in place of mData's own value, so it is
-  ''' only as current as the last IsValid call that set it.
+  ''' only as current as the last IsValid or Update call that set it.
   ''' </summary>
   Private mErrorDescription As String = ""
   '------------------------------------------------------------------------------------
@@ -314,7 +314,7 @@ Public Class GARegister1
       '|     To stop block manipulation change the text 'Start of Manual Edit Block'
       '|     to the text 'End of Manual Edit Block'
       'get default DXCode (register has no default DXCode on attribute)
-      If CStr(mData.Field("DXCode")) = "" Then
+      If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
           ' An empty DXCode gets a generated one. If DXCode is already set and the user option
           ' UpdateRegisterXML is on, DXCode is overwritten with Code on every save.
           mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
@@ -328,7 +328,7 @@ Public Class GARegister1
       mData.let_Field("SYS_FLAGS", _
           CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
       'generate exportcode
-      If CStr(mData.Field("ExportCode")) = "" Then _
+      If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then _
           mData.Field("ExportCode") = SAFServFunctions.GetDXCode(mData, "")
       '|End of Manual Edit Block 
       Dim uniqueError As String = SAFServFunctions.CheckUniqueFields(mData)
@@ -340,6 +340,7 @@ Public Class GARegister1
           ' description.
           mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
           mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = uniqueError
+          mErrorDescription = uniqueError
           Return False
       Else
           ' Reached only when no unique field clashes.
@@ -684,7 +685,7 @@ Public Class GARegister1
                   da(49, 0) = "WRShiftRow" : da(49, 1) = "IDGAREGISTER1" : da(49, 2) = True
                   ISAFObject_Attributes = da
               Case ISAFObjectAttributeEnum.saoErrorDescription
-                  ' This returns this object's own message, set by IsValid, not mData's.
+                  ' This returns this object's own message, set by IsValid or Update, not mData's.
                   Return mErrorDescription
               Case ISAFObjectAttributeEnum.saoModified
                   ' saoModified and saoLocked are always False here and never come from mData.

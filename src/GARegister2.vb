@@ -230,7 +230,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
     ' An empty DXCode is generated. A filled one is overwritten with Code only when the
     ' UpdateRegisterXML user option is on. This runs before CheckUniqueFields, so generated or
     ' copied values take part in the uniqueness check.
-    If mData.Field("DXCode") = "" Then
+    If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
       mData.Field("DXCode") = GetDXCode(mData, "")
     Else
       If mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
@@ -241,7 +241,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
     ' Clears only the 256 bit of SYS_FLAGS and keeps the rest. For example, 300 And (300 Xor 256)
     ' = 300 And 44 = 44, and 44 And (44 Xor 256) = 44 And 300 = 44.
     mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
-    If mData.Field("ExportCode") = "" Then
+    If IsDBNull(mData.Field("ExportCode")) OrElse mData.Field("ExportCode") = "" Then
       mData.Field("ExportCode") = GetDXCode(mData, "")
     End If
     Dim sError As String
@@ -253,6 +253,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
       ISAFObject_CancelUpdate()
       mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
       mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = sError
+      mErrorDescription = sError
       Return False
     End If
 
@@ -570,7 +571,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
           Return aDepend
           ' END DEPEND CODE
         Case ISAFObjectAttributeEnum.saoErrorDescription
-          ' This returns the text set by IsValid, not the inner object's error.
+          ' This returns the text set by IsValid or Update, not the inner object's error.
           Return mErrorDescription
         Case ISAFObjectAttributeEnum.saoModified
           Return False

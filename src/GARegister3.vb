@@ -207,7 +207,7 @@ Public Class GARegister3
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
         ' An empty DXCode is always generated. A non-empty one is overwritten with Code only when
         ' the UpdateRegisterXML user option is on.
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
             mData.Field("DXCode") = GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then 'CR 22792
             mData.Field("DXCode") = mData.Field("Code")
@@ -220,7 +220,7 @@ Public Class GARegister3
         ' 44.
         mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
         ' Runs after the DXCode step and uses the same GetDXCode call.
-        If mData.Field("ExportCode") = "" Then mData.Field("ExportCode") = GetDXCode(mData, "")
+        If IsDBNull(mData.Field("ExportCode")) OrElse mData.Field("ExportCode") = "" Then mData.Field("ExportCode") = GetDXCode(mData, "")
         Dim UniqueCheck As String
         ' The uniqueness check runs after DXCode, TS, SYS_FLAGS and ExportCode are filled, so the
         ' generated codes are checked too. On a clash the whole pending edit is cancelled,
@@ -232,6 +232,7 @@ Public Class GARegister3
             ' The clash message is stored on mData. IsValid reads it back from there once mData
             ' reports itself invalid.
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = UniqueCheck
+            mErrorDescription = UniqueCheck
             ISAFObject_Update = False
             Exit Function
         End If
@@ -446,7 +447,7 @@ Public Class GARegister3
                     linkobj(49, 0) = "WRShiftRow" : linkobj(49, 1) = "IDGAREGISTER3" : linkobj(49, 2) = True 'CR 43201
                     ISAFObject_Attributes = linkobj
                 Case ISAFObjectAttributeEnum.saoErrorDescription
-                    ' Returns the message left by the last failed IsValid. A later successful
+                    ' Returns the message left by the last failed IsValid or Update. A later successful
                     ' check does not clear it.
                     ISAFObject_Attributes = mErrorDescription
                     Exit Property

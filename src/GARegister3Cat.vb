@@ -50,7 +50,7 @@ Public Class GARegister3Cat
                 oRes = mSAFConnect.Parent.InitObject("select top 1 A.ID" & subType & ", B.Category" & vbCrLf & _
                                                      "from " & subType & "CatRel A with (nolock) inner join " & subType & "Cat B with (nolock) on A.ID" & subType & "Cat=B.ID" & vbCrLf & _
                                                      "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
-                                                     "      and A.ID in (select ID" & subType & " from " & subType & "CatRel where ID" & subType & "Cat=" & mData.Field("ID") & ")" & vbCrLf & _
+                                                     "      and A.ID" & subType & " in (select ID" & subType & " from " & subType & "CatRel where ID" & subType & "Cat=" & mData.Field("ID") & ")" & vbCrLf & _
                                                      "group by A.ID" & subType & ", B.Category" & vbCrLf & _
                                                      "having Count(*)>1", "", "", "", SAFRecordSetType.srtForwardOnly)
                 ' Any row returned means at least one record sits in two categories of one group.
@@ -208,7 +208,7 @@ Public Class GARegister3Cat
         Dim b As Boolean
         ' An empty export code is generated. An existing one is overwritten with Code only when
         ' the UpdateRegisterXML user option is on.
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData)
         Else
             If CBool(mSAFConnect.GetUserOption(, "GDocument", "UpdateRegisterXML", 0, False)) = True Then
@@ -228,6 +228,7 @@ Public Class GARegister3Cat
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = result
+            mErrorDescription = result
             Return False
         End If
         b = mData.Update
@@ -405,7 +406,7 @@ Public Class GARegister3Cat
                     pars(4, 1) = "IDGAREGISTER3CAT"
                     pars(4, 2) = False
                     Return pars
-                ' Returns the message set by IsValid, not the inner object's error attribute.
+                ' Returns the message set by IsValid or Update, not the inner object's error attribute.
                 Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
                 ' This wrapper always reports not dirty and not new, whatever the inner object

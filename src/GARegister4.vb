@@ -17,7 +17,7 @@ Public Class GARegister4
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' Returned for SAFObjAttrLastError. Only IsValid fills it.
+    ''' Returned for SAFObjAttrLastError. IsValid and a failed Update fill it.
     ''' </summary>
     Private mErrorDescription As String = ""
     Private ReadOnly Property IsValid As Boolean Implements ISAFObject.IsValid
@@ -204,7 +204,7 @@ Public Class GARegister4
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
         ' An empty DXCode is always generated. A filled DXCode is overwritten with Code only when
         ' the UpdateRegisterXML user option is on.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -216,7 +216,7 @@ Public Class GARegister4
         mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
         ' ExportCode is filled after DXCode has been settled. It uses the same generator, but only
         ' when ExportCode is empty.
-        If CStr(mData.Field("ExportCode")) = "" Then
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then
             mData.Field("ExportCode") = SAFServFunctions.GetDXCode(mData, "")
         End If
         ' The unique check runs after DXCode, ExportCode, TS and SYS_FLAGS are filled in, so
@@ -226,9 +226,10 @@ Public Class GARegister4
         If systate <> "" Then
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
-            ' This writes the message to mData. Reading SAFObjAttrLastError through this object
-            ' returns mErrorDescription instead, which only IsValid sets.
+            ' This writes the message to mData and to mErrorDescription, which reading
+            ' SAFObjAttrLastError through this object returns.
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = systate
+            mErrorDescription = systate
             ISAFObject_Update = False
         Else
             ISAFObject_Update = mData.Update

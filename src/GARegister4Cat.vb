@@ -45,7 +45,7 @@ Public Class GARegister4Cat
                 "select top 1 A.ID" & s & ", B.Category" & vbCrLf & _
                 "from " & s & "CatRel A with (nolock) inner join " & s & "Cat B with (nolock) on A.ID" & s & "Cat=B.ID" & vbCrLf & _
                 "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
-                "      and A.ID in (select ID" & s & " from " & s & "CatRel where ID" & s & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
+                "      and A.ID" & s & " in (select ID" & s & " from " & s & "CatRel where ID" & s & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
                 "group by A.ID" & s & ", B.Category" & vbCrLf & _
                 "having Count(*)>1", "", "", "", SAFTypeLibNET.SAFRecordSetType.srtForwardOnly)
                 ' Any returned row means some register would belong to two categories of the same
@@ -187,7 +187,7 @@ Public Class GARegister4Cat
     Private Function ISAFObject_Update() As Boolean Implements SAFTypeLibNET.ISAFObject.Update
         ' An empty DXCode is generated. Otherwise DXCode follows Code only when the user option
         ' UpdateRegisterXML is on.
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
             mData.Field("DXCode") = ServFunctions.SAFServFunctions.GetDXCode(mData, "")
         ElseIf CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -205,6 +205,7 @@ Public Class GARegister4Cat
             ISAFObject_CancelUpdate()
             mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription) = err
+            mErrorDescription = err
             Return False
         End If
 

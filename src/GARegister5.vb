@@ -19,7 +19,7 @@ Public Class GARegister5
     Private mParent As ISAFObject
 
     ''' <summary>
-    ''' Set by IsValid and returned through Attributes(ErrorsDescription).
+    ''' Set by IsValid and a failed Update, and returned through Attributes(ErrorsDescription).
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -226,7 +226,7 @@ Public Class GARegister5
         ' DXCode is filled before ExportCode and before the uniqueness check, so generated codes
         ' are checked too. A non-empty DXCode is overwritten with Code only when the
         ' UpdateRegisterXML user option is on.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             'set DXCode to Code
@@ -240,7 +240,7 @@ Public Class GARegister5
         ' unchanged.
         mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
 
-        If CStr(mData.Field("ExportCode")) = "" Then mData.Field("ExportCode") = GetDXCode(mData, "")
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then mData.Field("ExportCode") = GetDXCode(mData, "")
 
         ' A non-empty message means a duplicate was found. Pending edits are then discarded, the
         ' reason is put on mData, and False is returned without calling mData.Update.
@@ -249,6 +249,7 @@ Public Class GARegister5
             CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = Message
+            mErrorDescription = Message
             Return False
         End If
 

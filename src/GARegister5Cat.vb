@@ -18,7 +18,7 @@ Partial Public Class GARegister5Cat
         Private mData As ISAFObject
         Private mParent As ISAFObject
         ''' <summary>
-        ''' Holds the message from the last failed IsValid check. The soaError attribute returns it.
+        ''' Holds the message from the last failed IsValid check or Update. The soaError attribute returns it.
         ''' </summary>
         Dim mErrorDescription As String = ""
 
@@ -57,7 +57,7 @@ Partial Public Class GARegister5Cat
                     "select top 1 A.ID" & Tbl & ", B.Category" & vbCrLf & _
                     "from " & Tbl & "CatRel A with (nolock) inner join " & Tbl & "Cat B with (nolock) on A.ID" & Tbl & "Cat=B.ID" & vbCrLf & _
                     "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
-                    "      and A.ID in (select ID" & Tbl & " from " & Tbl & "CatRel where ID" & Tbl & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
+                    "      and A.ID" & Tbl & " in (select ID" & Tbl & " from " & Tbl & "CatRel where ID" & Tbl & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
                     "group by A.ID" & Tbl & ", B.Category" & vbCrLf & _
                     "having Count(*)>1",, , , SAFRecordSetType.srtForwardOnly)
 
@@ -212,7 +212,7 @@ Partial Public Class GARegister5Cat
         Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
             ' An empty DXCode is generated. A filled one is replaced by Code only when the user
             ' option UpdateRegisterXML is set; the default of 0 leaves it alone.
-            If CStr(mData.Field("DXCode")) = "" Then
+            If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
                 mData.Field("DXCode") = GetDXCode(mData)
             ElseIf CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0)) Then
                 mData.Field("DXCode") = mData.Field("Code")
@@ -234,6 +234,7 @@ Partial Public Class GARegister5Cat
                 ISAFObject_CancelUpdate()
                 mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
                 mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = mError
+                mErrorDescription = mError
                 Return False
             End If
             Dim result As Boolean = mData.Update()

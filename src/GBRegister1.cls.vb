@@ -242,7 +242,7 @@ Public Class GBRegister1
         ' A blank DXCode is generated. A filled one is replaced by Code only when the
         ' UpdateRegisterXML user option is on. If the option is off, an existing DXCode is left
         ' alone.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = ServFunctions.SAFServFunctions.GetDXCode(mData, "")
 
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
@@ -259,7 +259,7 @@ Public Class GBRegister1
 
         ' ExportCode is filled after DXCode using the same generator. It is never overwritten once
         ' it is set.
-        If CStr(mData.Field("ExportCode")) = "" Then
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then
             mData.Field("ExportCode") = ServFunctions.SAFServFunctions.GetDXCode(mData, "")
         End If
 
@@ -272,6 +272,7 @@ Public Class GBRegister1
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = strMessage
+            mErrorDescription = strMessage
             ISAFObject_Update = False
             Exit Function
         End If

@@ -20,7 +20,7 @@ Public Class GBRegister1Cat
    Private mData As ISAFObject
    Private mParent As ISAFObject
    ''' <summary>
-   ''' Set only by IsValid. For SAFDataErrorDescription, the Attributes getter returns this value
+   ''' Set by IsValid and a failed Update. For SAFDataErrorDescription, the Attributes getter returns this value
    ''' rather than the inner object's.
    ''' </summary>
    Private mErrorDescription As String = ""
@@ -65,7 +65,7 @@ Public Class GBRegister1Cat
             o = mSAFConnect.Parent.InitObject("select top 1 A.ID" & lCat & ", B.Category" & vbNewLine &
                       "from " & lCat & "CatRel A with (nolock) inner join " & lCat & "Cat B with (nolock) on A.ID" & lCat & "Cat=B.ID" & vbNewLine &
                           "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbNewLine &
-                          "      and A.ID in (select ID" & lCat & " from " & lCat & "CatRel where ID" & lCat & "Cat=" & mData.Field("ID") & ")" & vbNewLine &
+                          "      and A.ID" & lCat & " in (select ID" & lCat & " from " & lCat & "CatRel where ID" & lCat & "Cat=" & mData.Field("ID") & ")" & vbNewLine &
                       "group by A.ID" & lCat & ", B.Category" & vbNewLine &
                       "having Count(*)>1")
             ' Any row returned means some item would have two categories with the same name.
@@ -208,7 +208,7 @@ Public Class GBRegister1Cat
    Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
       ' An empty DXCode is always generated. Otherwise, the user option makes DXCode follow Code
       ' on every save.
-      If mData.Field("DXCode") = "" Then
+      If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
          mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData)
       ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0) Then
          mData.Field("DXCode") = mData.Field("Code")
@@ -227,6 +227,7 @@ Public Class GBRegister1Cat
          ISAFObject_CancelUpdate()
          mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
          mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = ret
+         mErrorDescription = ret
          Return False
       End If
       result = mData.Update

@@ -9,8 +9,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
 Partial Public Class GBRegister2
 	Implements ISAFObject
 	''' <summary>
-	''' All data access is delegated to mData. mErrorDescription holds only the validation message
-	''' that is produced here.
+	''' All data access is delegated to mData. mErrorDescription holds the validation and unique-check
+	''' messages.
 	''' </summary>
 	Private mSAFConnect As ISAFConnect
 	Private mData As ISAFObject
@@ -221,7 +221,7 @@ Partial Public Class GBRegister2
 
         ' An empty DXCode is always generated. A filled one is replaced by Code only when the user
         ' option is on, and then on every save.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = GetDXCode(mData)
         Else
             If mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, 0) Then
@@ -238,7 +238,7 @@ Partial Public Class GBRegister2
 
         ' ExportCode is derived the same way as an empty DXCode, but it is never overwritten once
         ' it holds a value.
-        If CStr(mData.Field("ExportCode")) = "" Then
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then
             mData.Field("ExportCode") = GetDXCode(mData)
         End If
 
@@ -250,6 +250,7 @@ Partial Public Class GBRegister2
             Call ISAFObject_CancelUpdate()
             mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription) = UFLD
+            mErrorDescription = UFLD
             Return False
         End If
         result = mData.Update

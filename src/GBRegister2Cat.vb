@@ -56,7 +56,7 @@ Public Class GBRegister2Cat
                 rs2 = mSAFConnect.Parent.InitObject("select top 1 A.ID" & type2 & ", B.Category" & vbCrLf & _
                                                     "from " & type2 & "CatRel A with (nolock) inner join " & type2 & "Cat B with (nolock) on A.ID" & type2 & "Cat=B.ID" & vbCrLf & _
                                                     "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
-                                                    "      and A.ID in (select ID" & type2 & " from " & type2 & "CatRel where ID" & type2 & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
+                                                    "      and A.ID" & type2 & " in (select ID" & type2 & " from " & type2 & "CatRel where ID" & type2 & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
                                                     "group by A.ID" & type2 & ", B.Category" & vbCrLf & _
                                                     "having Count(*)>1", _
                                                                "", "", "")
@@ -223,7 +223,7 @@ Public Class GBRegister2Cat
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
         ' An empty DXCode is always generated. A filled one is replaced by Code only when the
         ' UpdateRegisterXML user option is on.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         ElseIf CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -246,6 +246,7 @@ Public Class GBRegister2Cat
 
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = err
+            mErrorDescription = err
             Return False
         End If
 

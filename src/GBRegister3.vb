@@ -211,7 +211,7 @@ Imports Mellaria.SAF.ServFunctions
         ' DXCode is filled before the uniqueness check, so the derived value is checked too. An
         ' empty DXCode is always derived. A filled one is overwritten with Code only when the user
         ' option UpdateRegisterXML is on.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = GetDXCode(mData, "")  ' Code passed as argument is ""
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -223,7 +223,7 @@ Imports Mellaria.SAF.ServFunctions
         mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
         ' ExportCode is derived only when empty. It comes after the DXCode step, so both get a
         ' value before CheckUniqueFields runs.
-        If CStr(mData.Field("ExportCode")) = "" Then mData.Field("ExportCode") = GetDXCode(mData, "")
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then mData.Field("ExportCode") = GetDXCode(mData, "")
         ' An empty string from CheckUniqueFields means no clash. Any other text is the message for
         ' the user.
         Dim vreturn As String = CheckUniqueFields(mData)
@@ -233,6 +233,7 @@ Imports Mellaria.SAF.ServFunctions
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = vreturn
+            mErrorDescription = vreturn
             Return False
         End If
         Return mData.Update
@@ -523,8 +524,8 @@ Imports Mellaria.SAF.ServFunctions
                     links(42, 2) = True
                     ISAFObject_Attributes = links
                 Case ISAFObjectAttributeEnum.saoErrorDescription
-                    ' This returns only the text saved by IsValid, not the text stored on the
-                    ' inner object.
+                    ' This returns the text saved by IsValid or Update, not the inner object's
+                    ' own.
                     ISAFObject_Attributes = mErrorDescription
                 Case ISAFObjectAttributeEnum.saoModified
                     ISAFObject_Attributes = False

@@ -170,7 +170,7 @@ Public Class GBRegister3Cat
                 rsA = mSAFConnect.Parent.InitObject("select top 1 A.ID" & RealType & ", B.Category" & vbCrLf & _
                                                 "from " & RealType & "CatRel A with (nolock) inner join " & RealType & "Cat B with (nolock) on A.ID" & RealType & "Cat=B.ID" & vbCrLf & _
                                                 "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
-                                                "      and A.ID in (select ID" & RealType & " from " & RealType & "CatRel where ID" & RealType & "Cat=" & mData.Field("ID") & ")" & vbCrLf & _
+                                                "      and A.ID" & RealType & " in (select ID" & RealType & " from " & RealType & "CatRel where ID" & RealType & "Cat=" & mData.Field("ID") & ")" & vbCrLf & _
                                                 "group by A.ID" & RealType & ", B.Category" & vbCrLf & _
                                                 "having Count(*)>1")
                 ' A single row is enough to fail, because the query only returns groups with
@@ -242,6 +242,7 @@ Public Class GBRegister3Cat
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = ErrMsg
+            mErrorDescription = ErrMsg
             ISAFObject_Update = False
             Exit Function
         End If
@@ -419,7 +420,7 @@ Public Class GBRegister3Cat
                     Exit Property
 
                 Case ISAFObjectAttributeEnum.saoErrorDescription
-                    ' Returns the text set by IsValid, not the message stored on mData.
+                    ' Returns the text set by IsValid or Update, not mData's own.
                     ISAFObject_Attributes = mErrorDescription
                     Exit Property
 

@@ -283,7 +283,7 @@ Public Class GBRegister4
         Dim sCheckInUse As String
 
         'Check DXCode
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             ' GetDXCode runs only when DXCode is empty. Because of the ElseIf, the user option
             ' that copies Code applies only to records that already have a DXCode, so a blank
             ' DXCode is never filled from Code here.
@@ -301,7 +301,7 @@ Public Class GBRegister4
         mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
 
         'Check ExportCode
-        If CStr(mData.Field("ExportCode")) = "" Then
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then
             mData.Field("ExportCode") = GetDXCode(mData, "")
         End If
 
@@ -320,6 +320,7 @@ Public Class GBRegister4
             'Don't dirty the object only set the attributes
             mData.[Attributes](ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.[Attributes](ISAFObjectAttributeEnum.saoErrorDescription) = sCheckInUse
+            mErrorDescription = sCheckInUse
             Return False
         End If
 

@@ -23,8 +23,8 @@ Public Class GBRegister4Cat
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' IsValid writes this message and the ERROR_DESCRIPTION attribute getter returns it. It is
-    ''' never cleared, so it keeps the last failure until the next one overwrites it.
+    ''' IsValid and a failed Update write this message and the ERROR_DESCRIPTION attribute getter
+    ''' returns it. It is never cleared, so it keeps the last failure until the next one overwrites it.
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -63,7 +63,7 @@ Public Class GBRegister4Cat
                 lQueryName = mSAFConnect.Parent.InitObject("select top 1 A.ID" & TableName & ", B.Category" & vbCrLf & _
                                        "from " & TableName & "CatRel A with (nolock) inner join " & TableName & "Cat B with (nolock) on A.ID" & TableName & "Cat=B.ID" & vbCrLf & _
                                        "where B.Category=N'" & Replace(Trim$(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
-                                       "      and A.ID in (select ID" & TableName & " from " & TableName & "CatRel where ID" & TableName & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
+                                       "      and A.ID" & TableName & " in (select ID" & TableName & " from " & TableName & "CatRel where ID" & TableName & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
                                        "group by A.ID" & TableName & ", B.Category" & vbCrLf & _
                                        "having Count(*)>1", "", "", "", SAFTypeLibNET.SAFRecordSetType.srtForwardOnly)
                 ' Any returned row is a name clash, so one row is enough, hence "top 1".
@@ -218,7 +218,7 @@ Public Class GBRegister4Cat
         Dim lcUnique As String
 
         ' Check DXCode
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -237,6 +237,7 @@ Public Class GBRegister4Cat
             ISAFObject_CancelUpdate()
             mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoItemBlocked) = False  ' Force attribute Updating to False (because it is true after CancelUpdate for UI)
             mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription) = lcUnique  ' This optional has to be used by client to show errors
+            mErrorDescription = lcUnique
             Return False
         End If
         lReply = mData.Update

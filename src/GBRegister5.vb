@@ -231,7 +231,7 @@ Public Class GBRegister5
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
         ' DXCode is filled before the uniqueness check below, so a generated code is checked for
         ' duplicates like a typed one.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData)
         Else
             ' When this user option is on, every save of a record that already has a DXCode
@@ -248,7 +248,7 @@ Public Class GBRegister5
 
         ' ExportCode is filled from the same generator as DXCode, and only when it is empty. A
         ' typed export code is kept.
-        If CStr(mData.Field("ExportCode")) = "" Then mData.Field("ExportCode") = SAFServFunctions.GetDXCode(mData)
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then mData.Field("ExportCode") = SAFServFunctions.GetDXCode(mData)
 
         Dim rez As Boolean
         Dim UniqueFields As String
@@ -262,6 +262,7 @@ Public Class GBRegister5
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = UniqueFields
+            mErrorDescription = UniqueFields
             Return False
         End If
 
@@ -554,7 +555,7 @@ Public Class GBRegister5
                     rc(42, 1) = "IDGBREGISTER5"
                     rc(42, 2) = True
                     Return rc
-                ' This returns the text kept by IsValid, not the description held by mData.
+                ' This returns the text kept by IsValid or Update, not the description held by mData.
                 Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.saoModified

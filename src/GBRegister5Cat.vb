@@ -19,8 +19,8 @@ Public Class GBRegister5Cat
     Private mData As Mellaria.SAF.SAFTypeLibNET.ISAFObject
     Private mParent As Mellaria.SAF.SAFTypeLibNET.ISAFObject
     ''' <summary>
-    ''' Set only by IsValid. The ISAFObjectErrorDescription attribute reads it from here instead of
-    ''' from mData.
+    ''' Set by IsValid and a failed Update. The ISAFObjectErrorDescription attribute reads it from
+    ''' here instead of from mData.
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -55,7 +55,7 @@ Public Class GBRegister5Cat
                 pRS = mSAFConnect.Parent.InitObject("select top 1 A.ID" & Radix & ", B.Category" & vbCrLf & _
                                            "from " & Radix & "CatRel A with (nolock) inner join " & Radix & "Cat B with (nolock) on A.ID" & Radix & "Cat=B.ID" & vbCrLf & _
                                            "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
-                                           "      and A.ID in (select ID" & Radix & " from " & Radix & "CatRel where ID" & Radix & "Cat=" & CStr(mData.Field("ID")) & ")" & _
+                                           "      and A.ID" & Radix & " in (select ID" & Radix & " from " & Radix & "CatRel where ID" & Radix & "Cat=" & CStr(mData.Field("ID")) & ")" & _
                                            vbCrLf & "group by A.ID" & Radix & ", B.Category" & vbCrLf & "having Count(*)>1", "", "", "", SAFRecordSetType.srtForwardOnly)
                 ' One such row is enough to reject the record.
                 If Not pRS.EOF() Then
@@ -202,7 +202,7 @@ Public Class GBRegister5Cat
     Private Function Update() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Update
         'On Update we'll set DXCode.
 
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             ' An empty DXCode is generated on save. A filled one is replaced by Code only when the
             ' UpdateRegisterXML user option is on, and is otherwise left as it is.
             mData.Field("DXCode") = GetDXCode(mData, "")
@@ -219,10 +219,11 @@ Public Class GBRegister5Cat
         Dim message As String = CheckUniqueFields(mData)
         If message <> "" Then
             ' Cancelling discards the DXCode, TS and flag edits made above. The message is stored
-            ' on mData's attributes, not in mErrorDescription.
+            ' on mData's attributes and in mErrorDescription.
             CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = message
+            mErrorDescription = message
             Update = False
             Exit Function
         End If

@@ -29,7 +29,11 @@ Public Class CategoryTests
     <Theory, MemberData(NameOf(Categories))>
     Public Sub CategorySave(type As String)
         Dim category As ISAFObject = Create(type)
-        Add(category, "C1")
+        category.AddNew()
+        category.Field("DXCODE") = DBNull.Value
+        category.Field("CODE") = "C1"
+        category.Field("NAME") = "Name"
+        Assert.True(category.Update())
         Dim row As ISAFObject = Stored("SELECT * FROM " & type)
         Assert.NotEqual("", CStr(row.Field("DXCODE")))
         Assert.False(IsDBNull(row.Field("TS")))
@@ -38,6 +42,7 @@ Public Class CategoryTests
         category.Field("CODE") = "C1"
         category.Field("NAME") = "Again"
         Assert.False(category.Update())
+        Assert.StartsWith(Translate("Err_NotUnique"), CStr(category.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)))
         Assert.Equal(1, Stored("SELECT ID FROM " & type).Count)
         category.AddNew()
         category.Field("NAME") = "No code"
@@ -56,6 +61,10 @@ Public Class CategoryTests
         AddMembership(register, id, other)
         AddMembership(register, id, catId)
         Assert.True(category.IsValid, CStr(category.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)))
+        ' The record now stands in two categories of group G.
+        AddMembership(register, id, AddCategory(category, "G2", "G"))
+        Assert.False(category.IsValid)
+        Assert.Equal(Translate("Err_CatName") & " " & Translate("Err_CatRel"), CStr(category.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)))
     End Sub
 
     <Theory, MemberData(NameOf(Memberships))>

@@ -20,6 +20,8 @@ Public Class RegisterTests
     Public Sub SaveNewRecord(type As String)
         Dim register As ISAFObject = Create(type)
         register.AddNew()
+        register.Field("DXCODE") = DBNull.Value
+        register.Field("EXPORTCODE") = DBNull.Value
         register.Field("CODE") = "A1"
         register.Field("NAME") = "First"
         Assert.True(register.IsValid)
@@ -61,6 +63,7 @@ Public Class RegisterTests
         register.Field("CODE") = "DUP"
         register.Field("NAME") = "Again"
         Assert.False(register.Update())
+        Assert.StartsWith(Translate("Err_NotUnique"), CStr(register.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)))
         ' The edit was cancelled: nothing is pending that a second Update could store.
         Assert.True(register.Update())
         Assert.Equal(1, Stored("SELECT ID FROM " & type).Count)
