@@ -406,7 +406,7 @@ Public Class GARegister2Cat
                     pars(4, 1) = "IDGAREGISTER2CAT"
                     pars(4, 2) = False
                     Return pars
-                ' Returns the message set by IsValid or Update, not the inner object's error attribute.
+                ' Returns the message set by IsValid or Update, not the inner object's error.
                 Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
                 ' This wrapper always reports not dirty and not new, whatever the inner object

@@ -447,8 +447,8 @@ Public Class GARegister3
                     linkobj(49, 0) = "WRShiftRow" : linkobj(49, 1) = "IDGAREGISTER3" : linkobj(49, 2) = True 'CR 43201
                     ISAFObject_Attributes = linkobj
                 Case ISAFObjectAttributeEnum.saoErrorDescription
-                    ' Returns the message left by the last failed IsValid or Update. A later successful
-                    ' check does not clear it.
+                    ' Returns the message left by the last failed IsValid or Update. A later
+                    ' successful check does not clear it.
                     ISAFObject_Attributes = mErrorDescription
                     Exit Property
                 Case ISAFObjectAttributeEnum.saoModified

@@ -18,7 +18,8 @@ Partial Public Class GARegister5Cat
         Private mData As ISAFObject
         Private mParent As ISAFObject
         ''' <summary>
-        ''' Holds the message from the last failed IsValid check or Update. The soaError attribute returns it.
+        ''' Holds the message from the last failed IsValid check or Update. The soaError attribute
+        ''' returns it.
         ''' </summary>
         Dim mErrorDescription As String = ""
 

@@ -20,8 +20,8 @@ Public Class GBRegister1Cat
    Private mData As ISAFObject
    Private mParent As ISAFObject
    ''' <summary>
-   ''' Set by IsValid and a failed Update. For SAFDataErrorDescription, the Attributes getter returns this value
-   ''' rather than the inner object's.
+   ''' Set by IsValid and a failed Update. For SAFDataErrorDescription, the Attributes getter
+   ''' returns this value rather than the inner object's.
    ''' </summary>
    Private mErrorDescription As String = ""
    Private Property ISAFObject_Parent As ISAFObject Implements ISAFObject.Parent

@@ -24,7 +24,8 @@ Public Class GBRegister4Cat
     Private mParent As ISAFObject
     ''' <summary>
     ''' IsValid and a failed Update write this message and the ERROR_DESCRIPTION attribute getter
-    ''' returns it. It is never cleared, so it keeps the last failure until the next one overwrites it.
+    ''' returns it. It is never cleared, so it keeps the last failure until the next one
+    ''' overwrites it.
     ''' </summary>
     Private mErrorDescription As String = ""
 

@@ -555,7 +555,7 @@ Public Class GBRegister5
                     rc(42, 1) = "IDGBREGISTER5"
                     rc(42, 2) = True
                     Return rc
-                ' This returns the text kept by IsValid or Update, not the description held by mData.
+                ' This returns the text kept by IsValid or Update, not mData's description.
                 Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.saoModified
