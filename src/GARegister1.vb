@@ -95,8 +95,8 @@ Public Class GARegister1
       '|**************************************************************************************************
       '|DoNotCustomise
       'Audit
-      If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
-          ' The audit entry is written only when GetAudit returns 4. Val turns non-numeric
+      If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, AuditActionEnum.sfAudEdit) = AuditActionEnum.sfAudEdit Then
+          ' The audit entry is written only when GetAudit returns sfAudEdit. Val turns non-numeric
           ' TargetID text into 0, so only a number is joined into this SQL. The type name
           ' doubles as the table name.
           l = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & Val(CStr(SAFServFunctions.ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.srtReadOnly)
@@ -441,7 +441,7 @@ Public Class GARegister1
   '------------------------------------------------------------------------------------
   Private Function _
       ISAFObject_Find(ByVal vFind As String, _
-                      Optional ByVal direction As SAFFindDirectionEnum = 0) _
+                      Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) _
                       As Boolean Implements ISAFObject.Find
       Return mData.Find(vFind, direction)
   End Function

@@ -61,9 +61,9 @@ Imports Mellaria.SAF.SAFParamsTypeLib
     Next tmpParams
 #End Region
 
-    ' One audit entry is written after the whole loop, and only when GetAudit returns 4 for this
-    ' type.
-    If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, 4) = 4 Then
+    ' One audit entry is written after the whole loop, and only when GetAudit returns sfAudEdit
+    ' for this type.
+    If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, AuditActionEnum.sfAudEdit) = AuditActionEnum.sfAudEdit Then
       Dim iObj As ISAFObject
       Dim targetID As Integer
       ' If TargetID is not a number, targetID stays 0 and the query looks up ID=0.

@@ -55,7 +55,7 @@ Public Class GARegister3
         With mSAFConnect
             ' The audit entry is written once per call, not once per merged ID. It is written
             ' whether or not any merge succeeded, but only if the target ID still exists.
-            If .GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
+            If .GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, AuditActionEnum.sfAudEdit) = AuditActionEnum.sfAudEdit Then
                 ' TargetID goes through Val and CInt before it is joined into the SQL, so only an
                 ' integer reaches the query. "12abc" becomes 12 and "abc" becomes 0.
                 aObj = .Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CInt(Val(CStr(ParamsValue(params, "TargetID")))), "", "", "", SAFRecordSetType.srtReadOnly)

@@ -62,7 +62,7 @@ Public Class GARegister4
 
         ' The audit entry is written whenever the audit level returned is 4, whether or not any
         ' merge above succeeded. It is written only if the TargetID row still exists.
-        If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, 4) = 4 Then
+        If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, AuditActionEnum.sfAudEdit) = AuditActionEnum.sfAudEdit Then
             ' Val then CLng turns TargetID into a whole number. "12abc" gives 12, and a
             ' non-numeric value gives 0, which matches no row.
             Dim tObj As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CLng(Val(CStr(SAFServFunctions.ParamsValue(params, "TargetID")))), "", "", "", SAFRecordSetType.srtReadOnly)
@@ -271,7 +271,7 @@ Public Class GARegister4
                                         Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
     Private Function ISAFObject_ChangeStructure(ByVal newFields As ISAFFields) As Boolean Implements ISAFObject.ChangeStructure

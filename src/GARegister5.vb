@@ -65,9 +65,9 @@ Public Class GARegister5
             If id <> 0 AndAlso AggrRec(mData, id, params) Then rc = True
         Next
 
-        ' The audit entry is written only when GetAudit returns 4. A non-numeric TargetID becomes
+        ' The audit entry is written only when GetAudit returns sfAudEdit. A non-numeric TargetID becomes
         ' 0. Nothing is logged if the target row is not found.
-        If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, 4) = 4 Then
+        If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, AuditActionEnum.sfAudEdit) = AuditActionEnum.sfAudEdit Then
             Dim targetID As Integer = 0
             If IsNumeric(ParamsValue(params, "TargetID")) Then targetID = CInt(ParamsValue(params, "TargetID"))
             Dim rs As ISAFObject = mSAFConnect.Parent.InitObject( _
@@ -294,7 +294,7 @@ Public Class GARegister5
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 

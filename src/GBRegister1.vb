@@ -72,9 +72,9 @@ Public Class GBRegister1
             End If
         Next
 
-        ' The audit entry is written only when the audit query returns 4. It is written whether or
-        ' not any merge succeeded.
-        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
+        ' The audit entry is written only when the audit query returns sfAudEdit. It is written
+        ' whether or not any merge succeeded.
+        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, AuditActionEnum.sfAudEdit) = AuditActionEnum.sfAudEdit Then
             ' Val then CLng turns TargetID into a number before it goes into the SQL text, so text
             ' that is not numeric becomes 0 instead of SQL.
             myTargetData = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & _

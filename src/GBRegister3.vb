@@ -59,7 +59,7 @@ Imports Mellaria.SAF.ServFunctions
         Next
         ' The audit entry is written whenever the audit level is 4, whether or not any record was
         ' merged. It uses the Code of the target record.
-        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
+        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, AuditActionEnum.sfAudEdit) = AuditActionEnum.sfAudEdit Then
             ' TargetID goes through Val and CLng, so only a number reaches the SQL text.
             ' Non-numeric text becomes 0.
             Dim rs As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CLng(Val(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.srtReadOnly)
@@ -176,7 +176,7 @@ Imports Mellaria.SAF.ServFunctions
                 .Name = "GBREGISTER3CATREL"
                 .FType = SAFDataType.sdtObject
                 .LinkObject = "GBREGISTER3CATREL"
-                .LinkAttributes = &H2001
+                .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField
                 .LinkQuery = "IDGBREGISTER3=<?>"
                 With .LinkProperty
                     .Name = "IDGBREGISTER3"

@@ -114,7 +114,7 @@ Public Class GBRegister3Cat
                 .Name = "GBREGISTER3CATREL"
                 ' A link field. It loads GBREGISTER3CATREL rows whose IDGBREGISTER3CAT equals this
                 ' record's ID, which is bound to <?> in LinkQuery.
-                .FType = 1000 'Link
+                .FType = SAFDataType.sdtObject
                 .LinkObject = "GBREGISTER3CATREL"
                 .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField Or LinkAttributeEnum.safLinkCascade
                 .LinkQuery = "IDGBREGISTER3CAT=<?>"

@@ -94,7 +94,7 @@ Public Class GBRegister3CatRel
       .FType = SAFTypeLibNET.SAFDataType.sdtInteger
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSystem) = True
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
-      .IndexType = 2
+      .IndexType = SAFTypeLibNET.IndexTypeEnum.indUnique
     End With
     lFields.Add(lField)
 

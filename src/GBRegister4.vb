@@ -220,7 +220,7 @@ Public Class GBRegister4
         field = fields.newField
         With field
             .Name = "GBREGISTER4CATREL"
-            .FType = 1000 'sfObject
+            .FType = SAFDataType.sdtObject
             .LinkObject = "GBREGISTER4CATREL"
             .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField
             ' LinkProperty pairs the child column IDGBREGISTER4 with this object's ID field, the

@@ -171,7 +171,7 @@ Public Class GBRegister5Cat
             .Name = "GBREGISTER5CATREL"
             .FType = SAFDataType.sdtObject
             .LinkObject = "GBREGISTER5CATREL"
-            .LinkAttributes = 8195
+            .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField Or LinkAttributeEnum.safLinkCascade
             ' The link property pairs the child column IDGBREGISTER5CAT with this record's ID, the
             ' same column LinkQuery filters on.
             .LinkQuery = "IDGBREGISTER5CAT=<?>"
