@@ -289,14 +289,12 @@ Public Class GARegister1
   Private Function _
           ISAFObject_AddNew() As Boolean _
           Implements ISAFObject.AddNew
-      Dim result As Boolean
       '|Start of Manual Edit Bloc 
       '|     This block is used to maintain AddNew add-on functionality 
       '|     To stop block manipulation change the text 'Start of Manual Edit Block'
-      result = mData.AddNew
+      Return mData.AddNew
       '|     to the text 'End of Manual Edit Block'
       '|End of Manual Edit Block 
-      ISAFObject_AddNew = result
   End Function
   '------------------------------------------------------------------------------------
   '  ISAFObject_Update
@@ -309,7 +307,6 @@ Public Class GARegister1
       ' then the unique check runs on those filled-in values, and only then is mData.Update
       ' called. The SYS_FLAGS step computes x And (x Xor 256), which clears only bit 256. For
       ' example, 259 becomes 259 And 3 = 3, while 3 stays 3 And 259 = 3.
-      Dim result As Boolean
       '|Start of Manual Edit Bloc       This block is used to maintain Update add-on functionality 
       '|     To stop block manipulation change the text 'Start of Manual Edit Block'
       '|     to the text 'End of Manual Edit Block'
@@ -344,9 +341,8 @@ Public Class GARegister1
           Return False
       Else
           ' Reached only when no unique field clashes.
-          result = mData.Update
+          Return mData.Update
       End If
-      ISAFObject_Update = result
   End Function
   '------------------------------------------------------------------------------------
   '  ISAFObject_CancelUpdate

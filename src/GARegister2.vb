@@ -12,9 +12,8 @@ Imports Mellaria.SAF.SAFParamsTypeLib
 
   Private ReadOnly Property ISAFObject_IsValid As Boolean Implements ISAFObject.IsValid
     Get
-      Dim myIsValid As Boolean
-      ' The inner object's own error text is copied so that AttributeError on this object returns
-      ' it.
+      ' The inner object's own error text is copied so that saoErrorDescription on this object
+      ' returns it.
       If Not mData.IsValid Then
         mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
         Return False
@@ -29,8 +28,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
         Return False
       End If
-      myIsValid = True
-      Return myIsValid
+      Return True
     End Get
   End Property
 
@@ -175,7 +173,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
       .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
       .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
       ' DXCODE and CODE carry this index type here and are declared unique under
-      ' AttributeSortUserFields. Keep both places in step.
+      ' saoGroupings. Keep both places in step.
       .IndexType = IndexTypeEnum.indDunique
     End With
     fields.Add(fld)
@@ -221,9 +219,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
   End Function
 
   Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-    Dim myAddNew As Boolean
-    myAddNew = mData.AddNew
-    Return myAddNew
+    Return mData.AddNew
   End Function
 
   Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
@@ -335,7 +331,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         ' "Obj.Field" writes into a field of a linked sub-object. Only the first dot splits, so
         ' "A.B.C" sets field "B.C" on object A.
         If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-          ' Field objects are switched on before mData.Field returns the sub-object.
+          ' saoCrossObjectIndex is switched on before mData.Field returns the sub-object.
           mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
           Dim vPos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
           Dim iObj As ISAFObject = mData.Field(Left(pIndex, vPos - 1))

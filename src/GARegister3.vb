@@ -26,7 +26,7 @@ Public Class GARegister3
                 IsValid = False
             ElseIf mData.EOF() Then
                 IsValid = True
-            ElseIf IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then 'Riassegnato al Parent
+            ElseIf IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then
                 mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                 IsValid = False
             Else
@@ -37,7 +37,7 @@ Public Class GARegister3
     End Property
 
     Public Function AggregateRecords(ByRef params As ISAFParams)
-        Dim cont As Object
+        Dim result As Object
         Dim param As ISAFParams
         Dim I_ID As Integer
         Dim aObj As ISAFObject
@@ -45,9 +45,9 @@ Public Class GARegister3
         For Each param In ParamsObject(params, "ID")
             I_ID = ParamsValue(param, "")
             ' An ID of 0 converts to False and is skipped.
-            If I_ID Then 'If obj is managed...
+            If I_ID Then
                 If AggrRec(mData, I_ID, params) Then
-                    cont = True
+                    result = True
                 End If
             End If
         Next
@@ -65,9 +65,9 @@ Public Class GARegister3
                 aObj = Nothing
             End If
         End With
-        ' This is True if at least one AggrRec call succeeded. Otherwise cont was never assigned
+        ' This is True if at least one AggrRec call succeeded. Otherwise result was never assigned
         ' and the result is Nothing, not False.
-        AggregateRecords = cont
+        AggregateRecords = result
     End Function
 
     Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
@@ -84,7 +84,7 @@ Public Class GARegister3
                 ISAFObject_Execute = AggregateRecords(params)
             Case Else
                 ' Any other command name is passed through to mData unchanged.
-                ISAFObject_Execute = mData.Execute(name, params, 0) 'Field Execute
+                ISAFObject_Execute = mData.Execute(name, params, 0)
         End Select
     End Function
 
@@ -163,7 +163,7 @@ Public Class GARegister3
                 .FType = SAFDataType.sdtVarChar
                 .Size = 127
                 ' CODE and DXCODE are the only fields that also get unique indexes in
-                ' sfCustomInstantiate. NAME and EXPORTCODE rely only on this field attribute.
+                ' saoGroupings. NAME and EXPORTCODE rely only on this field attribute.
                 .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
                 .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
                 .IndexType = IndexTypeEnum.indDunique
@@ -275,15 +275,15 @@ Public Class GARegister3
 
 
     Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
-        ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery) 'Field Requery
+        ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
     Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
-        ISAFObject_Find = mData.Find(vFind, direction) 'Field Find
+        ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 
     Private Function ISAFObject_ChangeStructure(ByVal newFields As ISAFFields) As Boolean Implements ISAFObject.ChangeStructure
-        ISAFObject_ChangeStructure = mData.ChangeStructure(newFields) 'Field ChangeStructure
+        ISAFObject_ChangeStructure = mData.ChangeStructure(newFields)
     End Function
 
     Private ReadOnly Property ISAFObject_LinkProperty() As ISAFProperty Implements ISAFObject.LinkProperty
@@ -312,8 +312,7 @@ Public Class GARegister3
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                     mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then 'If pIndex is a link field....
-                ' Set before the linked object is touched, so errors on the link field are flagged
-                ' on this object.
+                ' Set before the linked object is touched.
                 mData.Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex) = True
                 Dim R As Integer
                 Dim aObj As ISAFObject
@@ -452,7 +451,7 @@ Public Class GARegister3
                     ISAFObject_Attributes = mErrorDescription
                     Exit Property
                 Case ISAFObjectAttributeEnum.saoModified
-                    ' This object is never transactional, whatever mData reports.
+                    ' Always False for this object, whatever mData reports.
                     ISAFObject_Attributes = False
                     Exit Property 'CR 16353
                 Case ISAFObjectAttributeEnum.saoLocked
@@ -460,7 +459,7 @@ Public Class GARegister3
                 Case ISAFObjectAttributeEnum.saoTransactionID
                     ISAFObject_Attributes = 3036
                 Case Else
-                    ISAFObject_Attributes = mData.Attributes(index) 'Field default property
+                    ISAFObject_Attributes = mData.Attributes(index)
             End Select
         End Get
         Set(ByVal Value As Object)

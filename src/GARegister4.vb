@@ -17,13 +17,13 @@ Public Class GARegister4
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' Returned for SAFObjAttrLastError. IsValid and a failed Update fill it.
+    ''' Returned for saoErrorDescription. IsValid and a failed Update fill it.
     ''' </summary>
     Private mErrorDescription As String = ""
     Private ReadOnly Property IsValid As Boolean Implements ISAFObject.IsValid
         Get
             ' A framework-level failure takes precedence, and its message is copied so that
-            ' LastError returns it.
+            ' saoErrorDescription returns it.
             If Not mData.IsValid Then
                 mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
@@ -60,8 +60,8 @@ Public Class GARegister4
             End If
         Next
 
-        ' The audit entry is written whenever the audit level returned is 4, whether or not any
-        ' merge above succeeded. It is written only if the TargetID row still exists.
+        ' The audit entry is written whenever the audit level returned is sfAudEdit, whether or not
+        ' any merge above succeeded. It is written only if the TargetID row still exists.
         If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, AuditActionEnum.sfAudEdit) = AuditActionEnum.sfAudEdit Then
             ' Val then CLng turns TargetID into a whole number. "12abc" gives 12, and a
             ' non-numeric value gives 0, which matches no row.
@@ -222,14 +222,14 @@ Public Class GARegister4
         ' The unique check runs after DXCode, ExportCode, TS and SYS_FLAGS are filled in, so
         ' generated codes are checked too. On failure the edit is cancelled and those fill-ins are
         ' lost along with the user's changes.
-        Dim systate As String = SAFServFunctions.CheckUniqueFields(mData)
-        If systate <> "" Then
+        Dim uniqueError As String = SAFServFunctions.CheckUniqueFields(mData)
+        If uniqueError <> "" Then
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             ' This writes the message to mData and to mErrorDescription, which reading
-            ' SAFObjAttrLastError through this object returns.
-            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = systate
-            mErrorDescription = systate
+            ' saoErrorDescription through this object returns.
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = uniqueError
+            mErrorDescription = uniqueError
             ISAFObject_Update = False
         Else
             ISAFObject_Update = mData.Update
@@ -298,8 +298,8 @@ Public Class GARegister4
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             Else
-                ' A dotted name such as "A.B" writes field B of the object held in field A, and
-                ' marks the relation as forced. The name is split at the first dot only, so
+                ' A dotted name such as "A.B" writes field B of the object held in field A, after
+                ' saoCrossObjectIndex is set. The name is split at the first dot only, so
                 ' "A.B.C" passes "B.C" on to A.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                     mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)

@@ -19,14 +19,14 @@ Public Class GARegister5
     Private mParent As ISAFObject
 
     ''' <summary>
-    ''' Set by IsValid and a failed Update, and returned through Attributes(ErrorsDescription).
+    ''' Set by IsValid and a failed Update, and returned through Attributes(saoErrorDescription).
     ''' </summary>
     Private mErrorDescription As String = ""
 
 	Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             ' The inner object's validation comes first, and its error text is copied so that
-            ' Attributes(ErrorsDescription) returns it.
+            ' Attributes(saoErrorDescription) returns it.
             If Not mData.IsValid Then
                 mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
@@ -217,9 +217,7 @@ Public Class GARegister5
     End Function
 
     Private Function AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim rc As Boolean = mData.AddNew
-
-        Return rc
+        Return mData.AddNew
     End Function
 
     Private Function Update() As Boolean Implements ISAFObject.Update
@@ -330,7 +328,8 @@ Public Class GARegister5
                 mData.Field(pIndex) = Value
             Else
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    ' The set attribute is raised before the nested object is fetched and written.
+                    ' The saoCrossObjectIndex attribute is raised before the nested object is
+                    ' fetched and written.
                     mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                     Dim dot As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim fo As ISAFObject = mData.Field(Left(pIndex, dot - 1))

@@ -179,7 +179,7 @@ Public Class GBRegister1
                 .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
                 .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
                 ' The unique index here and on CODE must match the U_GBRegister1_DXCODE and
-                ' U_GBRegister1_CODE entries returned for saAttrCValidations.
+                ' U_GBRegister1_CODE entries returned for saoGroupings.
                 .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(objField)
@@ -228,15 +228,10 @@ Public Class GBRegister1
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim blnAddNew As Boolean
-
-        blnAddNew = mData.AddNew()
-
-        Return blnAddNew
+        Return mData.AddNew()
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-        Dim blnUpdate As Boolean
         Dim strMessage As String
 
         ' A blank DXCode is generated. A filled one is replaced by Code only when the
@@ -276,9 +271,7 @@ Public Class GBRegister1
             ISAFObject_Update = False
             Exit Function
         End If
-        blnUpdate = mData.Update()
-
-        Return blnUpdate
+        Return mData.Update()
     End Function
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
@@ -513,7 +506,7 @@ Public Class GBRegister1
                     Return False
 
                 Case ISAFObjectAttributeEnum.saoTransactionID
-                    Return 3042 'GBR1 object version
+                    Return 3042 'GBR1 transaction ID
 
                 Case Else
                     Return mData.Attributes(index)

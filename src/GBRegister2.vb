@@ -18,7 +18,7 @@ Partial Public Class GBRegister2
 	Private mErrorDescription As String = ""
 	
 	''' <summary>
-	''' The data object's own error is copied so that Attributes(sErrorDescription) can return it.
+	''' The data object's own error is copied so that Attributes(saoErrorDescription) can return it.
 	''' </summary>
 	Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
 		Get
@@ -61,7 +61,7 @@ Partial Public Class GBRegister2
             End If
         Next
         ' The audit entry is written once after the loop, whether or not any merge succeeded, and
-        ' only when auditing covers all actions.
+        ' only when the audit query returns sfAudEdit.
         If mSAFConnect.GetAudit(0, "REGISTER", Me.ISAFObject_SAFType, 0) = AuditActionEnum.sfAudEdit Then
             ' Appending "" and applying Val turns a missing or empty TargetID into 0, and CLng
             ' keeps the SQL fragment numeric.
@@ -166,7 +166,7 @@ Partial Public Class GBRegister2
             .Size = 127
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
-            ' DXCODE and CODE carry indexes here, and sClusterInfo declares both as unique.
+            ' DXCODE and CODE carry indexes here, and saoGroupings declares both as unique.
             .IndexType = IndexTypeEnum.indDunique
         End With
         FLDS.Add(FLD)
@@ -210,14 +210,11 @@ Partial Public Class GBRegister2
         ISAFObject_Init = mData.Init
     End Function
 	Private Function ISAFObject_AddNew() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.AddNew
-        Dim result As Boolean
-        result = mData.AddNew
-        Return result
+        Return mData.AddNew
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Update
-        Dim result As Boolean
-        Dim UFLD As String
+        Dim strMessage As String
 
         ' An empty DXCode is always generated. A filled one is replaced by Code only when the user
         ' option is on, and then on every save.
@@ -243,19 +240,17 @@ Partial Public Class GBRegister2
         End If
 
         '---if the record is already existing in the db with different id it generates an error
-        UFLD = CheckUniqueFields(mData)
-        If UFLD <> "" Then
-            ' The pending edit is cancelled first, then the object is flagged as having no data
-            ' and given the conflict text. mData.Update is never reached on this path.
+        strMessage = CheckUniqueFields(mData)
+        If strMessage <> "" Then
+            ' The pending edit is cancelled first, then saoItemBlocked is cleared and the object
+            ' is given the conflict text. mData.Update is never reached on this path.
             Call ISAFObject_CancelUpdate()
             mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoItemBlocked) = False
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription) = UFLD
-            mErrorDescription = UFLD
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription) = strMessage
+            mErrorDescription = strMessage
             Return False
         End If
-        result = mData.Update
-
-        Return result
+        Return mData.Update
     End Function
 	Private Function ISAFObject_CancelUpdate() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.CancelUpdate
         ISAFObject_CancelUpdate = mData.CancelUpdate
@@ -315,11 +310,12 @@ Partial Public Class GBRegister2
 			If IsReference(Value) AndAlso Not (TypeOf Value Is String) Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then '---this is done for compatibility with vb5 REGDATA.Field("CATREGISTERS.CODE") = xxx
-                ' The data object is marked local before the linked object is fetched and written.
+                ' saoCrossObjectIndex is set on the data object before the linked object is
+                ' fetched and written.
                 mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim lpos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
-                Dim drddRec As ISAFObject = mData.Field(Left(pIndex, lpos - 1))
-                drddRec.Field(Mid(pIndex, lpos + 1)) = Value
+                Dim obj As ISAFObject = mData.Field(Left(pIndex, lpos - 1))
+                obj.Field(Mid(pIndex, lpos + 1)) = Value
             Else
                 mData.let_Field(pIndex, Value)
             End If
@@ -521,8 +517,8 @@ Partial Public Class GBRegister2
                     ISAFObject_Attributes = res
                 Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
-                ' These attributes always report False. They do not block the AddNew or Delete
-                ' methods, which forward to the data object unconditionally.
+                ' These attributes always report False here and are not passed on to the data
+                ' object.
                 Case ISAFObjectAttributeEnum.saoModified
                     Return False
                 Case ISAFObjectAttributeEnum.saoLocked

@@ -35,8 +35,7 @@ Imports Mellaria.SAF.ServFunctions
                     mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                     Return False
                 End If
-                Dim vReturn As Boolean = True
-                IsValid = vReturn
+                IsValid = True
             End If
         End Get
     End Property
@@ -57,8 +56,8 @@ Imports Mellaria.SAF.ServFunctions
                 End If
             End If
         Next
-        ' The audit entry is written whenever the audit level is 4, whether or not any record was
-        ' merged. It uses the Code of the target record.
+        ' The audit entry is written whenever the audit level is sfAudEdit, whether or not any record
+        ' was merged. It uses the Code of the target record.
         If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, AuditActionEnum.sfAudEdit) = AuditActionEnum.sfAudEdit Then
             ' TargetID goes through Val and CLng, so only a number reaches the SQL text.
             ' Non-numeric text becomes 0.
@@ -153,8 +152,8 @@ Imports Mellaria.SAF.ServFunctions
                 .FType = SAFDataType.sdtVarChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
-                ' DXCODE and CODE carry secondary indexes. These match the unique constraints
-                ' listed under CLUSTERED_INDEXES, so the two places must change together.
+                ' DXCODE and CODE carry indDunique indexes. These match the unique constraints
+                ' listed under saoGroupings, so the two places must change together.
                 .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
                 .IndexType = IndexTypeEnum.indDunique
             End With
@@ -226,14 +225,14 @@ Imports Mellaria.SAF.ServFunctions
         If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then mData.Field("ExportCode") = GetDXCode(mData, "")
         ' An empty string from CheckUniqueFields means no clash. Any other text is the message for
         ' the user.
-        Dim vreturn As String = CheckUniqueFields(mData)
-        ' A duplicate code cancels the pending edit and clears IN_UPDATE. The message is stored on
-        ' the inner object, and Update returns False without writing.
-        If vreturn <> "" Then
+        Dim strMessage As String = CheckUniqueFields(mData)
+        ' A duplicate code cancels the pending edit and clears saoItemBlocked. The message is stored
+        ' on the inner object, and Update returns False without writing.
+        If strMessage <> "" Then
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
-            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = vreturn
-            mErrorDescription = vreturn
+            mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = strMessage
+            mErrorDescription = strMessage
             Return False
         End If
         Return mData.Update

@@ -32,7 +32,7 @@ Public Class GBRegister5
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             If Not mData.IsValid Then
-                ' The inner object's message is copied so that saErrorDescription on this object
+                ' The inner object's message is copied so that saoErrorDescription on this object
                 ' returns it.
                 mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
@@ -67,7 +67,7 @@ Public Class GBRegister5
 
         ' The log entry is written once for the target record, not once per merged ID. It is
         ' written even when no record was merged, and only when auditing for this register is set
-        ' to saUpdate.
+        ' to sfAudEdit.
         If mSAFConnect.GetAudit(0, "REGISTER", SAFType) = AuditActionEnum.sfAudEdit Then
             Dim auditData As ISAFObject
 
@@ -190,8 +190,7 @@ Public Class GBRegister5
                 .Name = "GBREGISTER5CATREL"
                 .FType = SAFDataType.sdtObject
                 .LinkObject = "GBREGISTER5CATREL"
-                ' With cascade update, the linked GBREGISTER5CATREL rows follow changes to this
-                ' record.
+                ' The GBREGISTER5CATREL rows are linked as members through a linked field.
                 .LinkAttributes = LinkAttributeEnum.safLinkToMember + LinkAttributeEnum.safLinkedField
                 ' The placeholder takes the value named by the link property, which is this
                 ' record's ID.
@@ -222,10 +221,7 @@ Public Class GBRegister5
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim rez As Boolean
-
-        rez = mData.AddNew()
-        Return rez
+        Return mData.AddNew()
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
@@ -250,7 +246,6 @@ Public Class GBRegister5
         ' typed export code is kept.
         If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then mData.Field("ExportCode") = SAFServFunctions.GetDXCode(mData)
 
-        Dim rez As Boolean
         Dim UniqueFields As String
 
         ' A non-empty result is the error text that is shown. An empty string means no unique
@@ -258,7 +253,7 @@ Public Class GBRegister5
         UniqueFields = SAFServFunctions.CheckUniqueFields(mData)
         If UniqueFields <> "" Then
             ' Cancelling discards the pending edit, including TS and any codes generated above.
-            ' The invalid flag and message are set after it, and mData.Update is never reached.
+            ' saoItemBlocked and the message are set after it, and mData.Update is never reached.
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
             mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription) = UniqueFields
@@ -266,8 +261,7 @@ Public Class GBRegister5
             Return False
         End If
 
-        rez = mData.Update()
-        Return rez
+        Return mData.Update()
     End Function
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
@@ -410,7 +404,7 @@ Public Class GBRegister5
         Get
             Select Case index
                 ' A new params object is built on each read. The unique constraints listed here
-                ' must match the saIndexUnique fields on DXCODE and CODE in InitFields.
+                ' must match the indDunique fields on DXCODE and CODE in InitFields.
                 Case ISAFObjectAttributeEnum.saoGroupings
                     Dim prms As SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
                     ParamsValue(prms, "Clustered") = "ID"
