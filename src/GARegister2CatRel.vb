@@ -100,7 +100,7 @@ Public Class GARegister2CatRel
                 .Name = "IDGAREGISTER2CAT"
                 .FType = SAFDataType.sdtInteger
                 .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
-                ' UpdateCascade is set on both link IDs.
+                ' safUpdateCascade is set on both link IDs.
                 .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
                 .IndexType = IndexTypeEnum.indSecondary
             End With
@@ -163,16 +163,11 @@ Public Class GARegister2CatRel
 
 
     Private Function ISAFObject_AddNew() As Boolean Implements SAFTypeLibNET.ISAFObject.AddNew
-        Dim vRes As Boolean
-        vRes = mData.AddNew
-
-        Return vRes
+        Return mData.AddNew
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements SAFTypeLibNET.ISAFObject.Update
-        Dim vRes As Boolean
-        vRes = mData.Update
-        Return vRes
+        Return mData.Update
     End Function
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements SAFTypeLibNET.ISAFObject.CancelUpdate
@@ -330,7 +325,7 @@ Public Class GARegister2CatRel
                     ' The message comes from the last IsValid call and is never cleared here.
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.saoModified
-                    ' This object always reports itself as bound and not searchable, whatever the
+                    ' This object always reports saoModified and saoLocked as False, whatever the
                     ' data object holds.
                     Return False
                 Case ISAFObjectAttributeEnum.saoLocked

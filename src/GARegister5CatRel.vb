@@ -48,7 +48,7 @@ Public Class GARegister5CatRel
                 .Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.safUpdateCascade) = True
 
                 ' The secondary index here pairs with the I_GARegister5CatRel_IDGAREGISTER5CAT
-                ' entry returned for isafObjClusters.
+                ' entry returned for saoGroupings.
                 .IndexType = IndexTypeEnum.indSecondary
             End With
             .Add(fld)
@@ -99,7 +99,7 @@ Public Class GARegister5CatRel
 
     End Sub
 
-#Region "Implementaci≤n de ISAFObject"
+#Region "Implementación de ISAFObject"
 
     Private mSAFConnect As Mellaria.SAF.SAFTypeLibNET.ISAFConnect
     Private mData As ISAFObject
@@ -108,7 +108,7 @@ Public Class GARegister5CatRel
 
     Public ReadOnly Property IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
         Get
-            ' The category check is skipped while a record is being added. When it fails, it
+            ' The category check is skipped while saoUnbound is set. When it fails, it
             ' returns before the engine's own validation runs.
             If Not mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoUnbound) Then
                 ' Strips the trailing "CatRel" from SAFType. "GARegister5CatRel" has 17
@@ -130,7 +130,7 @@ Public Class GARegister5CatRel
             IsValid = mData.IsValid
 
             If Not IsValid Then
-                ' Keeps the engine's message so that Attributes(isafObjErrorDescription) can
+                ' Keeps the engine's message so that Attributes(saoErrorDescription) can
                 ' return it.
                 mErrorDescription = mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription)
             End If
@@ -143,8 +143,6 @@ Public Class GARegister5CatRel
     End Property
 
     Function Execute(ByVal name As String, Optional ByRef params As Mellaria.SAF.SAFParamsTypeLib.ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Execute
-        Dim tmp As String
-
         ' pID is only used when the caller passes no params. A nonzero pID becomes the "ID"
         ' parameter. Because params is ByRef, the newly created object is handed back to the
         ' caller.
@@ -154,8 +152,6 @@ Public Class GARegister5CatRel
                 SAFServFunctions.ParamsValue(params, "ID", 1) = pID
             End If
         End If
-
-        tmp = name
 
         Return mData.Execute(name, params)
 
@@ -327,7 +323,8 @@ Public Class GARegister5CatRel
                 Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription
                     Attributes = mErrorDescription
 
-                ' ReadOnly and AutoLink are fixed to False here and are not taken from the engine.
+                ' saoModified and saoLocked are fixed to False here and are not taken from the
+                ' engine.
                 Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saoModified
                     Attributes = False
 

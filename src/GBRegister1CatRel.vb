@@ -18,7 +18,7 @@ Public Class GBRegister1CatRel : Implements ISAFObject
 
 
   ''' <summary>
-  ''' Checks the register and category pairing first, then the data object's own rules. An empty
+  ''' Checks the register and category pairing first, then the data object's own rules. An unbound
   ''' record skips the category check.
   ''' </summary>
   Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
@@ -100,7 +100,7 @@ Public Class GBRegister1CatRel : Implements ISAFObject
       .FType = SAFDataType.sdtInteger
       .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
       .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
-      ' Index 1 on the category ID. The index named in OBJ_ATTR_CLUSTEREDPARAMS names this same
+      ' Index 1 on the category ID. The index named in saoGroupings names this same
       ' field.
       .IndexType = IndexTypeEnum.indSecondary
     End With
@@ -158,19 +158,11 @@ Public Class GBRegister1CatRel : Implements ISAFObject
   End Function
 
   Private Function ISAFObject_AddNew() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.AddNew
-    Dim lBooReturn As Boolean
-
-    lBooReturn = mData.AddNew()
-
-    Return lBooReturn
+    Return mData.AddNew()
   End Function
 
   Private Function ISAFObject_Update() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Update
-    Dim lBooReturn As Boolean
-
-    lBooReturn = mData.Update
-
-    Return lBooReturn
+    Return mData.Update
   End Function
 
   Private Function ISAFObject_CancelUpdate() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.CancelUpdate
@@ -326,7 +318,7 @@ Public Class GBRegister1CatRel : Implements ISAFObject
         Case ISAFObjectAttributeEnum.saoLocked
           Return False
         Case ISAFObjectAttributeEnum.saoTransactionID
-          Return 3018 'Catrel Error
+          Return 3018
         Case Else
           Return mData.Attributes(Index)
       End Select

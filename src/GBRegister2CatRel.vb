@@ -15,7 +15,7 @@ Public Class GBRegister2CatRel
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' Starts empty, so saflastError returns "" before any validation has run.
+    ''' Starts empty, so saoErrorDescription returns "" before any validation has run.
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -23,7 +23,7 @@ Public Class GBRegister2CatRel
         Get
             Dim mIsValid As Boolean
 
-            ' Read-only objects skip the category check and go straight to the generic validation.
+            ' Unbound objects skip the category check and go straight to the generic validation.
             If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.saoUnbound)) Then
                 Dim BaseName As String
                 Dim mo As ISAFObject
@@ -50,8 +50,8 @@ Public Class GBRegister2CatRel
             End If
 
             mIsValid = mData.isValid
-            ' Copied here because reading saflastError returns mErrorDescription instead of asking
-            ' mData.
+            ' Copied here because reading saoErrorDescription returns mErrorDescription instead of
+            ' asking mData.
             If mIsValid = False Then mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription))
             ' With no current record this reports True even when the generic check failed, though
             ' mErrorDescription may still hold that failure's text.
@@ -117,7 +117,7 @@ Public Class GBRegister2CatRel
             .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
             ' This non-unique index matches the I_GBRegister2CatRel_IDGBREGISTER2CAT entry
-            ' reported by saflastSave.
+            ' reported by saoGroupings.
             .IndexType = IndexTypeEnum.indSecondary
         End With
         mFields.add(mField)
@@ -130,7 +130,7 @@ Public Class GBRegister2CatRel
             .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             .Attributes(ISAFFieldAttributeEnum.safUpdateCascade) = True
         End With
-        ' No IndexType here; this column is reported as the clustered key under saflastSave
+        ' No IndexType here; this column is reported as the clustered key under saoGroupings
         ' instead.
         mFields.add(mField)
 
@@ -259,7 +259,7 @@ Public Class GBRegister2CatRel
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 ' The change lands in the linked object, not in this row's fields, so this object
-                ' is flagged dirty first.
+                ' is flagged with saoCrossObjectIndex first.
                 mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim mo As ISAFObject
                 Dim nIndex As Integer
@@ -329,7 +329,6 @@ Public Class GBRegister2CatRel
                 ' Builds a new params object on every read, describing the table's key layout:
                 ' clustered on IDGBRegister2, primary ID, plus one named index.
                 Case ISAFObjectAttributeEnum.saoGroupings
-                    'Oggetto per la lettura dei dati nella lista
                     mParams = mSAFConnect.Parent.newISAFParams()
                     ServFunctions.SAFServFunctions.ParamsValue(mParams, New String() {"Clustered"}) = "IDGBRegister2"
                     ServFunctions.SAFServFunctions.ParamsValue(mParams, New String() {"Primary"}) = "ID"
@@ -339,8 +338,7 @@ Public Class GBRegister2CatRel
                 Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
 
-                ' These language attributes return fixed values here and are never taken from
-                ' mData.
+                ' These attributes return fixed values here and are never taken from mData.
                 Case ISAFObjectAttributeEnum.saoModified
                     Attributes = False
 

@@ -9,14 +9,14 @@ Public Class GBRegister3CatRel
   Dim mData As SAFTypeLibNET.ISAFObject
   Dim mParent As SAFTypeLibNET.ISAFObject
   ''' <summary>
-  ''' This text is returned through the LASTERROR attribute and is overwritten by every failed
-  ''' IsValid call.
+  ''' This text is returned through the saoErrorDescription attribute and is overwritten by every
+  ''' failed IsValid call.
   ''' </summary>
   Dim mErrorDescription As String = ""
 
   Private ReadOnly Property IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
     Get
-      ' Virtual objects skip the category check and go straight to the data engine's own
+      ' Unbound objects skip the category check and go straight to the data engine's own
       ' validation.
       If Not CBool(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoUnbound)) Then
         Dim lStr As String
@@ -35,8 +35,8 @@ Public Class GBRegister3CatRel
         If lID <> 0 Then
           If CInt(lObject.Field("ID" & lStr & "Cat")) <> 0 Then
             If Not ServFunctions.SAFServFunctions.CheckCategory(mSAFConnect, lStr, lObject.Field("ID" & lStr), lObject.Field("ID" & lStr & "Cat")) Then
-              ' Returning here skips mData.IsValid entirely, so LASTERROR reports only the
-              ' category error.
+              ' Returning here skips mData.IsValid entirely, so saoErrorDescription reports only
+              ' the category error.
               mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFTypeLibNET.SAFLanguageEnum.salUser, SAFTypeLibNET.SAFLanguageEnum.salSystem)
               Return False
             End If
@@ -71,8 +71,6 @@ Public Class GBRegister3CatRel
       End If
 
     End If
-
-    Dim lExeName As String = name
 
     ' The engine always receives 0 as its ID argument; any ID travels inside params.
     Return mData.Execute(name, params, 0)
@@ -177,9 +175,7 @@ Public Class GBRegister3CatRel
   End Function
 
   Private Function Update() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Update
-    Dim lretr As Boolean
-    lretr = mData.Update()
-    Update = lretr
+    Update = mData.Update()
   End Function
 
   Private Function CancelUpdate() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.CancelUpdate
@@ -255,7 +251,7 @@ Public Class GBRegister3CatRel
       If IsReference(Value) AndAlso Not TypeOf Value Is String Then
         mData.Field(pIndex) = Value
       ElseIf InStr(1, pIndex, ".") > 0 Then
-        ' Lazy write is switched on before the nested write and is never switched off here.
+        ' saoCrossObjectIndex is switched on before the nested write and is never switched off here.
         mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
         lPos = InStr(1, pIndex, ".")
         Dim lObject As SAFTypeLibNET.ISAFObject = mData.Field(Left(pIndex, lPos - 1))
@@ -334,7 +330,8 @@ Public Class GBRegister3CatRel
         Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription
           Return mErrorDescription
 
-        ' This object reports itself as writable whatever mData's own attribute says.
+        ' This object reports saoModified and saoLocked as False whatever mData's own
+        ' attributes say.
         Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoModified
           Return False
 

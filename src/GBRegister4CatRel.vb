@@ -24,7 +24,7 @@ Public Class GBRegister4CatRel
     Private ReadOnly Property IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
         Get
             Dim result As Boolean
-            ' When the shared object already flags a data error, the category check is skipped and
+            ' When the shared object is flagged saoUnbound, the category check is skipped and
             ' validation goes straight to mData.
             If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.saoUnbound)) Then
                 ' The host table name comes from SAFType with its last six characters dropped:
@@ -243,8 +243,8 @@ Public Class GBRegister4CatRel
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                ' On-demand data is switched on before the link field is read, so the linked
-                ' object can be fetched for the nested assignment.
+                ' saoCrossObjectIndex is switched on before the link field is read for the nested
+                ' assignment.
                 mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim lSepIndex As Integer = InStr(1, pIndex, ".")
                 ' Split at the first dot. For "GBREGISTER4.X" the dot is at position 12, so link

@@ -47,8 +47,7 @@ Partial Public Class GBRegister5CatRel
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
         Get
 
-            ' The category check runs only when there is a current record. At EOF there are no
-            ' field values to test.
+            ' The category check runs only when saoUnbound is not set.
             If Not CBool(mData.Attributes(ISAFObjectAttributeEnum.saoUnbound)) Then
                 'CONTROLLO LE CATEGORIE
                 Dim mPrefix As String = Left(ISAFObject_SAFType, Len(ISAFObject_SAFType) - 6)
@@ -60,7 +59,7 @@ Partial Public Class GBRegister5CatRel
                     If CInt(.Field("ID" & mPrefix)) <> 0 AndAlso CInt(.Field("ID" & mPrefix & "Cat")) <> 0 Then
                         If Not SAFServFunctions.CheckCategory(mSAFConnect, mPrefix, CInt(.Field("ID" & mPrefix)), CInt(.Field("ID" & mPrefix & "Cat"))) Then
                             ' The text goes to mErrorDescription, which callers read back
-                            ' through the saScriptError attribute. Returning here skips the
+                            ' through the saoErrorDescription attribute. Returning here skips the
                             ' framework validation.
                             mErrorDescription = mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.salUser, SAFLanguageEnum.salSystem)
                             Return False
@@ -137,8 +136,8 @@ Partial Public Class GBRegister5CatRel
 
             mField = .newField()
             With mField
-                ' This is the category side of the link. Its PREHASHING index corresponds to
-                ' I_GBRegister5CatRel_IDGBREGISTER5CAT reported by the saFields attribute.
+                ' This is the category side of the link. Its indSecondary index corresponds to
+                ' I_GBRegister5CatRel_IDGBREGISTER5CAT reported by the saoGroupings attribute.
                 .Name = "IDGBREGISTER5CAT"
                 .FType = SAFDataType.sdtInteger
                 .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
@@ -150,7 +149,7 @@ Partial Public Class GBRegister5CatRel
             mField = .newField()
             With mField
                 ' This is the entry side of the link. It has no index type here because the
-                ' saFields attribute declares it as the clustered key.
+                ' saoGroupings attribute declares it as the clustered key.
                 .Name = "IDGBREGISTER5"
                 .FType = SAFDataType.sdtInteger
                 .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
@@ -384,8 +383,8 @@ Partial Public Class GBRegister5CatRel
                 Case ISAFObjectAttributeEnum.saoErrorDescription
                     ISAFObject_Attributes = mErrorDescription
 
-                ' Logging and security are always reported off for this object, and mData is
-                ' not asked.
+                ' saoModified and saoLocked are always reported off for this object, and mData
+                ' is not asked.
                 Case ISAFObjectAttributeEnum.saoModified
                     ISAFObject_Attributes = False
 
