@@ -75,7 +75,6 @@ Public Class GARegister1Cat
                 SAFServFunctions.ParamsValue(params, "ID", "1") = pID
             End If
         End If
-        Dim s As String = name
         ' Passes 0 as the ID because any ID is already carried in params.
         Return mData.Execute(name, params, 0)
     End Function
@@ -93,8 +92,8 @@ Public Class GARegister1Cat
             With fld
                 .Name = "ID"
                 .FType = SAFDataType.sdtInteger
-                .Attributes(2) = True   'ID
-                .Attributes(3) = True   'Fixed
+                .Attributes(ISAFFieldAttributeEnum.safSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
                 .IndexType = IndexTypeEnum.indUnique
             End With
             .Add(fld)
@@ -102,7 +101,7 @@ Public Class GARegister1Cat
             With fld
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.sdtText
-                .Attributes(3) = True   'Fixed
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(fld)
 
@@ -111,7 +110,7 @@ Public Class GARegister1Cat
                 .Name = "RECORD_STATE"
                 .FType = SAFDataType.sdtVarChar
                 .Size = 1
-                .Attributes(5) = True   'Has Intermediate Values
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
 
@@ -119,7 +118,7 @@ Public Class GARegister1Cat
             With fld
                 .Name = "TS"
                 .FType = SAFDataType.sdtTimeStamp
-                .Attributes(3) = True   'Fixed
+                .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             End With
             .Add(fld)
 
@@ -128,8 +127,8 @@ Public Class GARegister1Cat
                 .Name = "NAME"
                 .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(1) = True   'Required
-                .Attributes(5) = True   'Has Intermediate Values
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
 
@@ -138,8 +137,8 @@ Public Class GARegister1Cat
                 .Name = "DXCODE"
                 .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(1) = True   'Required
-                .Attributes(5) = True   'Has Intermediate Values
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
                 ' DXCODE and CODE are unique both here and in the cluster index list under
                 ' Attributes. Update also checks them before saving.
                 .IndexType = IndexTypeEnum.indDunique
@@ -151,8 +150,8 @@ Public Class GARegister1Cat
                 .Name = "CODE"
                 .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(1) = True   'Required
-                .Attributes(5) = True   'Has Intermediate Values
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
                 .IndexType = IndexTypeEnum.indDunique
             End With
             .Add(fld)
@@ -162,8 +161,8 @@ Public Class GARegister1Cat
                 .Name = "CATEGORY"
                 .FType = SAFDataType.sdtVarChar
                 .Size = 127
-                .Attributes(1) = True   'Required
-                .Attributes(5) = True   'Has Intermediate Values
+                .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
+                .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
             End With
             .Add(fld)
 
@@ -200,12 +199,10 @@ Public Class GARegister1Cat
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim b As Boolean = mData.AddNew()
-        Return b
+        Return mData.AddNew()
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-        Dim b As Boolean
         ' An empty export code is generated. An existing one is overwritten with Code only when
         ' the UpdateRegisterXML user option is on.
         If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
@@ -223,7 +220,7 @@ Public Class GARegister1Cat
         mData.let_Field("SYS_FLAGS", mData.Field("SYS_FLAGS") And (mData.Field("SYS_FLAGS") Xor 256))
         Dim result As String = SAFServFunctions.CheckUniqueFields(mData)
         If result <> "" Then
-            ' On a duplicate, the edit is cancelled and the dirty mark is cleared. The message is
+            ' On a duplicate, the edit is cancelled and saoItemBlocked is cleared. The message is
             ' stored on the inner object, and nothing is written.
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
@@ -231,8 +228,7 @@ Public Class GARegister1Cat
             mErrorDescription = result
             Return False
         End If
-        b = mData.Update
-        Return b
+        Return mData.Update
     End Function
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
@@ -409,7 +405,7 @@ Public Class GARegister1Cat
                 ' Returns the message set by IsValid or Update, not the inner object's error.
                 Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
-                ' This wrapper always reports not dirty and not new, whatever the inner object
+                ' This wrapper always reports not modified and not locked, whatever the inner object
                 ' holds.
                 Case ISAFObjectAttributeEnum.saoModified
                     Return False

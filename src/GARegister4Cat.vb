@@ -19,7 +19,7 @@ Public Class GARegister4Cat
     Private ReadOnly Property IsValid() As Boolean Implements SAFTypeLibNET.ISAFObject.IsValid
         Get
             ' The data layer's own check runs first. Its error is copied because this class
-            ' answers EXTENDED_ERR_DESC from mErrorDescription, not from mData.
+            ' answers saoErrorDescription from mErrorDescription, not from mData.
             If Not mData.IsValid Then
                 mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
@@ -69,7 +69,6 @@ Public Class GARegister4Cat
             params = mSAFConnect.Parent.newISAFParams
             If pID Then ServFunctions.SAFServFunctions.ParamsValue(params, "ID", "1") = pID
         End If
-        Dim toExec As String = name
         ' pID is not forwarded; the ID travels only inside params.
         Return mData.Execute(name, params, 0)
     End Function
@@ -130,7 +129,7 @@ Public Class GARegister4Cat
                 .Size = 127
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
-                ' DXCODE and CODE are unique here and in OBJECT_ADVANCED_CACHING_INFO; keep both
+                ' DXCODE and CODE are unique here and in saoGroupings; keep both
                 ' places in step.
                 .IndexType = SAFTypeLibNET.IndexTypeEnum.indDunique
             End With
@@ -157,7 +156,7 @@ Public Class GARegister4Cat
             f = .newField
             With f
                 ' Relation to the link rows whose IDGAREGISTER4CAT equals this record's ID.
-                ' Deleting a category takes no action on them.
+                ' They are linked as members, with cascade.
                 .Name = "GAREGISTER4CATREL"
                 .FType = SAFTypeLibNET.SAFDataType.sdtObject
                 .LinkObject = "GAREGISTER4CATREL"
@@ -199,7 +198,7 @@ Public Class GARegister4Cat
         ' 260 And 4 = 4. A value without the flag, such as 4, gives 4 And 260 = 4.
         mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
         ' Uniqueness is checked before writing. On failure the pending edit is cancelled, and the
-        ' error is left on the data layer's EXTENDED_ERR_DESC.
+        ' error is left on the data layer's saoErrorDescription.
         Dim err As String = ServFunctions.SAFServFunctions.CheckUniqueFields(mData)
         If err <> "" Then
             ISAFObject_CancelUpdate()
@@ -274,8 +273,8 @@ Public Class GARegister4Cat
             If IsReference(value) AndAlso Not (TypeOf value Is String) Then
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                ' Tells the data layer to ignore automatic-field handling and attribute changes
-                ' before writing through the related object.
+                ' Sets saoCrossObjectIndex on the data layer before writing through the related
+                ' object.
                 mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim pos As Integer = InStr(1, pIndex, ".")
                 Dim tmpObj As SAFTypeLibNET.ISAFObject = mData.Field(Left(pIndex, pos - 1))
@@ -372,8 +371,8 @@ Public Class GARegister4Cat
                     Return deps
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
-                ' Workspace modification and Execute are reported as not allowed, whatever the
-                ' data layer says.
+                ' saoModified and saoLocked are always reported as False, whatever the data
+                ' layer says.
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoModified
                     Return False
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoLocked

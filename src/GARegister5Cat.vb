@@ -18,14 +18,15 @@ Partial Public Class GARegister5Cat
         Private mData As ISAFObject
         Private mParent As ISAFObject
         ''' <summary>
-        ''' Holds the message from the last failed IsValid check or Update. The soaError attribute
-        ''' returns it.
+        ''' Holds the message from the last failed IsValid check or Update. The saoErrorDescription
+        ''' attribute returns it.
         ''' </summary>
         Dim mErrorDescription As String = ""
 
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
-            ' The engine's own error is copied so that reading soaError on this object reports it.
+            ' The engine's own error is copied so that reading saoErrorDescription on this object
+            ' reports it.
             If Not mData.IsValid Then
                 mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
@@ -205,8 +206,7 @@ Partial Public Class GARegister5Cat
         End Function
 
         Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim result As Boolean = mData.AddNew()
-        ISAFObject_AddNew = result
+        ISAFObject_AddNew = mData.AddNew()
     End Function
         ' Add a new record ready for modification
 
@@ -229,8 +229,8 @@ Partial Public Class GARegister5Cat
             Dim mError As String
             mError = CheckUniqueFields(mData)
             ' On a duplicate the pending changes, including the DXCode and TS set above, are
-            ' cancelled. The record is not written, and the message is left in soaError for the
-            ' caller.
+            ' cancelled. The record is not written, and the message is left in saoErrorDescription
+            ' for the caller.
             If mError <> "" Then
                 ISAFObject_CancelUpdate()
                 mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
@@ -238,50 +238,42 @@ Partial Public Class GARegister5Cat
                 mErrorDescription = mError
                 Return False
             End If
-            Dim result As Boolean = mData.Update()
-            ISAFObject_Update = result
+            ISAFObject_Update = mData.Update()
     End Function
         ' Add the record to the database. After adding, a new record can be configured.
 
         Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
-        Dim result As Boolean = mData.CancelUpdate()
-        ISAFObject_CancelUpdate = result
+        ISAFObject_CancelUpdate = mData.CancelUpdate()
     End Function
         ' Cancel changes done to the record (before AddNew or Update)
 
         Function ISAFObject_Delete() As Boolean Implements ISAFObject.Delete
-        Dim result As Boolean = mData.Delete()
-        ISAFObject_Delete = result
+        ISAFObject_Delete = mData.Delete()
     End Function
         ' Delete a record
 
         Function ISAFObject_Move(ByVal off As Int32, Optional ByVal start As Object = Nothing) As Boolean Implements ISAFObject.Move
-        Dim result As Boolean = mData.Move(off, start)
-        ISAFObject_Move = result
+        ISAFObject_Move = mData.Move(off, start)
     End Function
         ' Moves current record pointer (or start) off records (backwards when off is negative)
 
         Function ISAFObject_FirstRec() As Boolean Implements ISAFObject.FirstRec
-        Dim result As Boolean = mData.FirstRec()
-        ISAFObject_FirstRec = result
+        ISAFObject_FirstRec = mData.FirstRec()
     End Function
         ' Set the current record to the first one
 
         Function ISAFObject_LastRec() As Boolean Implements ISAFObject.LastRec
-        Dim result As Boolean = mData.LastRec()
-        ISAFObject_LastRec = result
+        ISAFObject_LastRec = mData.LastRec()
     End Function
         ' Set the current record to the last one
 
         Function ISAFObject_PrevRec() As Boolean Implements ISAFObject.PrevRec
-        Dim result As Boolean = mData.PrevRec()
-        ISAFObject_PrevRec = result
+        ISAFObject_PrevRec = mData.PrevRec()
     End Function
         ' Set the current record to the previous one
 
         Function ISAFObject_NextRec() As Boolean Implements ISAFObject.NextRec
-        Dim result As Boolean = mData.NextRec()
-        ISAFObject_NextRec = result
+        ISAFObject_NextRec = mData.NextRec()
     End Function
         ' Set the current record to the next one
 
@@ -293,19 +285,16 @@ Partial Public Class GARegister5Cat
         ' Returns the number of records in the object
 
         Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
-        Dim result As Boolean = mData.Requery(memberQuery, deep, localQuery)
-        ISAFObject_Requery = result
+        ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
         ' Re-query the object based on current criteria
 
         Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindForward) As Boolean Implements ISAFObject.Find
-        Dim result As Boolean = mData.Find(vFind, direction)
-        ISAFObject_Find = result
+        ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 
         Function ISAFObject_ChangeStructure(ByVal newFields As ISAFFields) As Boolean Implements ISAFObject.ChangeStructure
-        Dim result As Boolean = mData.ChangeStructure(newFields)
-        ISAFObject_ChangeStructure = result
+        ISAFObject_ChangeStructure = mData.ChangeStructure(newFields)
     End Function
         ' Change structure of the object
 
@@ -341,8 +330,8 @@ Partial Public Class GARegister5Cat
                 ' Only the first dot splits the name. For "A.B.C", field A is the sub-object and
                 ' "B.C" is passed to it.
                 Dim Pos As Integer = InStr(1, pIndex, ".")
-                Dim MainObj As ISAFObject = mData.Field(Left(pIndex, Pos - 1))
-                MainObj.Field(Mid(pIndex, Pos + 1)) = value
+                Dim o As ISAFObject = mData.Field(Left(pIndex, Pos - 1))
+                o.Field(Mid(pIndex, Pos + 1)) = value
             Else
                 mData.let_Field(pIndex, value)
             End If

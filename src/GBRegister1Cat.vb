@@ -20,7 +20,7 @@ Public Class GBRegister1Cat
    Private mData As ISAFObject
    Private mParent As ISAFObject
    ''' <summary>
-   ''' Set by IsValid and a failed Update. For SAFDataErrorDescription, the Attributes getter
+   ''' Set by IsValid and a failed Update. For saoErrorDescription, the Attributes getter
    ''' returns this value rather than the inner object's.
    ''' </summary>
    Private mErrorDescription As String = ""
@@ -87,7 +87,6 @@ Public Class GBRegister1Cat
             SAFServFunctions.ParamsValue(params, {"ID", "1"}) = pID
          End If
       End If
-      Dim appSpecificObjectFunction As String = name
       Return mData.Execute(name, params)
    End Function
 
@@ -146,7 +145,7 @@ Public Class GBRegister1Cat
          .Size = 127
          .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
          .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
-         ' DXCODE and CODE use the same index type. The default params below declare a separate
+         ' DXCODE and CODE use the same index type. The saoGroupings params below declare a separate
          ' unique index for each.
          .IndexType = IndexTypeEnum.indDunique
       End With
@@ -175,8 +174,8 @@ Public Class GBRegister1Cat
          .Name = "GBREGISTER1CATREL"
          .FType = SAFDataType.sdtObject
          .LinkObject = "GBREGISTER1CATREL"
-         ' The category is the master of its relation rows, and the minimum-cardinality rule is
-         ' ignored for them.
+         ' The child list belongs to this category: child records depend on it and are
+         ' removed along with it.
          .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField Or LinkAttributeEnum.safLinkCascade
          .LinkQuery = "IDGBREGISTER1CAT=<?>"
          ' Child rows are matched on their IDGBREGISTER1CAT column against this record's ID.
@@ -200,9 +199,7 @@ Public Class GBRegister1Cat
    End Function
 
    Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-      Dim result As Boolean
-      result = mData.AddNew
-      Return result
+      Return mData.AddNew
    End Function
 
    Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
@@ -218,10 +215,9 @@ Public Class GBRegister1Cat
       ' x And (x Xor 256) clears only bit 256 and keeps all other bits: 257 becomes 1, and 1 stays
       ' 1.
       mData.Field("SYS_FLAGS") = (CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
-      Dim result As Boolean
       Dim ret As String
       ' Uniqueness is checked before writing. On failure the edit is cancelled, the record is
-      ' marked unsaved and the message is stored on the inner object.
+      ' unblocked and the message is stored on the inner object.
       ret = SAFServFunctions.CheckUniqueFields(mData)
       If ret <> "" Then
          ISAFObject_CancelUpdate()
@@ -230,8 +226,7 @@ Public Class GBRegister1Cat
          mErrorDescription = ret
          Return False
       End If
-      result = mData.Update
-      Return result
+      Return mData.Update
    End Function
 
    Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
@@ -306,7 +301,7 @@ Public Class GBRegister1Cat
             mData.Field(pIndex) = value
          Else
             ' A dotted name is split at the first dot: "A.B.C" sets "B.C" on the object held in
-            ' field A, and the object is flagged as having a virtual property.
+            ' field A, and saoCrossObjectIndex is set on mData first.
             If InStr(1, pIndex, ".") > 0 Then
                mData.Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex) = True
                Dim pos As Integer = InStr(1, pIndex, ".")

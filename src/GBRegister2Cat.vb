@@ -29,8 +29,8 @@ Public Class GBRegister2Cat
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             Dim rs2 As ISAFObject
-            ' The wrapped object is checked first, and its error text is copied so ErrDescription
-            ' reports it.
+            ' The wrapped object is checked first, and its error text is copied so
+            ' saoErrorDescription reports it.
             If Not mData.IsValid Then
                 mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
@@ -81,8 +81,6 @@ Public Class GBRegister2Cat
                 ParamsValue(params, "ID", "1") = pID
             End If
         End If
-
-        Dim s As String = name
 
         ' The wrapped object always receives 0 as its ID, because any pID is already carried in
         ' params.
@@ -185,8 +183,8 @@ Public Class GBRegister2Cat
                 .Name = "GBREGISTER2CATREL"
                 .FType = SAFDataType.sdtObject
                 .LinkObject = "GBREGISTER2CATREL"
-                ' Child rows are cascaded and expanded automatically but cannot be edited through
-                ' this link.
+                ' The child list belongs to this category: child records depend on it and are
+                ' removed along with it.
                 .LinkAttributes = LinkAttributeEnum.safLinkToMember Or LinkAttributeEnum.safLinkedField Or LinkAttributeEnum.safLinkCascade
                 .LinkQuery = "IDGBREGISTER2CAT=<?>"
                 ' The link fills IDGBREGISTER2CAT in the query from this record's ID.
@@ -216,8 +214,7 @@ Public Class GBRegister2Cat
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim res As Boolean = mData.AddNew
-        Return res
+        Return mData.AddNew
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
@@ -240,8 +237,8 @@ Public Class GBRegister2Cat
         'check the unique fields
         Dim err As String = SAFServFunctions.CheckUniqueFields(mData)
         If err <> "" Then
-            ' On a duplicate the pending edit is cancelled, the object is marked invalid and the
-            ' message is stored, so callers read the reason through ErrDescription.
+            ' On a duplicate the pending edit is cancelled, the object is unblocked and the
+            ' message is stored, so callers read the reason through saoErrorDescription.
             ISAFObject_CancelUpdate()
 
             mData.Attributes(ISAFObjectAttributeEnum.saoItemBlocked) = False
@@ -250,8 +247,7 @@ Public Class GBRegister2Cat
             Return False
         End If
 
-        Dim res As Boolean = mData.Update
-        Return res
+        Return mData.Update
 
     End Function
 
@@ -416,7 +412,8 @@ Public Class GBRegister2Cat
                 Case ISAFObjectAttributeEnum.saoErrorDescription
                     Return mErrorDescription
 
-                ' Valid and IsColumn always report False here and never reach the wrapped object.
+                ' saoModified and saoLocked always report False here and never reach the wrapped
+                ' object.
                 Case ISAFObjectAttributeEnum.saoModified
                     Return False
 

@@ -82,7 +82,7 @@ Public Class GBRegister3Cat
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.safSysDef) = True
                 .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
-                ' DXCODE and CODE are unique indexes here, and SAFObjStandardParam declares the
+                ' DXCODE and CODE are unique indexes here, and saoGroupings declares the
                 ' matching unique constraints.
                 .IndexType = IndexTypeEnum.indDunique
             End With
@@ -135,7 +135,7 @@ Public Class GBRegister3Cat
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             ' The generic object's own rules run first. Its error text is copied so this object's
-            ' SAFObjErroredMessage attribute returns it.
+            ' saoErrorDescription attribute returns it.
             If Not mData.IsValid Then
                 mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription))
                 ISAFObject_IsValid = False
@@ -235,7 +235,7 @@ Public Class GBRegister3Cat
 
         'Check if the Cat & Cat is unique
         Dim ErrMsg As String = SAFServFunctions.CheckUniqueFields(mData)
-        ' On a uniqueness failure the pending edits are discarded and further updates are blocked.
+        ' On a uniqueness failure the pending edits are discarded and the item is unblocked.
         ' The message is stored on the inner data object, and False is returned without calling
         ' mData.Update.
         If ErrMsg <> "" Then
@@ -323,7 +323,8 @@ Public Class GBRegister3Cat
             If IsReference(Value) AndAlso Not TypeOf (Value) Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                ' The lazy attribute is set before the linked object is read from the field.
+                ' The saoCrossObjectIndex attribute is set before the linked object is read from
+                ' the field.
                 mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                 Dim Pos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim lo As ISAFObject = mData.Field(Left(pIndex, Pos - 1))

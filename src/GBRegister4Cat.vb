@@ -23,7 +23,7 @@ Public Class GBRegister4Cat
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' IsValid and a failed Update write this message and the ERROR_DESCRIPTION attribute getter
+    ''' IsValid and a failed Update write this message and the saoErrorDescription attribute getter
     ''' returns it. It is never cleared, so it keeps the last failure until the next one
     ''' overwrites it.
     ''' </summary>
@@ -36,12 +36,12 @@ Public Class GBRegister4Cat
     ' ================================ ISAFObject_IsValid =================================
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements SAFTypeLibNET.ISAFObject.IsValid
         Get
-            Dim lQueryName As ISAFObject
+            Dim rs As ISAFObject
             Dim TableName As String
             ' Check input data validity
             If Not mData.IsValid Then
-                ' Copy the inner object's message so callers that read ERROR_DESCRIPTION from this
-                ' object see why validation failed.
+                ' Copy the inner object's message so callers that read saoErrorDescription from
+                ' this object see why validation failed.
                 mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
             End If
@@ -61,14 +61,14 @@ Public Class GBRegister4Cat
                 ' Finds any item linked to this category that is also linked to more than one
                 ' category with this name, where this category counts as one of them. Single
                 ' quotes in the name are doubled so the name stays inside the N'' literal.
-                lQueryName = mSAFConnect.Parent.InitObject("select top 1 A.ID" & TableName & ", B.Category" & vbCrLf & _
+                rs = mSAFConnect.Parent.InitObject("select top 1 A.ID" & TableName & ", B.Category" & vbCrLf & _
                                        "from " & TableName & "CatRel A with (nolock) inner join " & TableName & "Cat B with (nolock) on A.ID" & TableName & "Cat=B.ID" & vbCrLf & _
                                        "where B.Category=N'" & Replace(Trim$(mData.Field("Category")), "'", "''") & "'" & vbCrLf & _
                                        "      and A.ID" & TableName & " in (select ID" & TableName & " from " & TableName & "CatRel where ID" & TableName & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & _
                                        "group by A.ID" & TableName & ", B.Category" & vbCrLf & _
                                        "having Count(*)>1", "", "", "", SAFTypeLibNET.SAFRecordSetType.srtForwardOnly)
                 ' Any returned row is a name clash, so one row is enough, hence "top 1".
-                If Not lQueryName.EOF Then
+                If Not rs.EOF Then
                     mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFTypeLibNET.SAFLanguageEnum.salUser, SAFTypeLibNET.SAFLanguageEnum.salSystem) & " " & mSAFConnect.Parent.Translate("Err_CatRel", SAFTypeLibNET.SAFLanguageEnum.salUser, SAFTypeLibNET.SAFLanguageEnum.salSystem)
                     Return False
                 End If
@@ -87,7 +87,6 @@ Public Class GBRegister4Cat
                 SAFServFunctions.ParamsValue(params, "ID", "1") = pID
             End If
         End If
-        Dim fname As String = name
         Return mData.Execute(name, params, 0)
     End Function
 
@@ -98,7 +97,7 @@ Public Class GBRegister4Cat
 #Region "Server Calls"
     ''' <summary>
     ''' Rebuilds the whole field list from scratch. Field names, types, sizes and unique indexes
-    ''' here must match the special fields reported by Attributes.
+    ''' here must match the saoGroupings reported by Attributes.
     ''' </summary>
     Private Sub InitFields()
         Dim Fields As ISAFFields
@@ -110,7 +109,7 @@ Public Class GBRegister4Cat
             .Name = "ID"
             .FType = SAFTypeLibNET.SAFDataType.sdtInteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSystem) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True  ' Mandatory and ID (Primary)
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
             .IndexType = SAFTypeLibNET.IndexTypeEnum.indUnique
         End With
         Fields.Add(field)
@@ -118,7 +117,7 @@ Public Class GBRegister4Cat
         With field
             .Name = "SYS_FLAGS"
             .FType = SAFTypeLibNET.SAFDataType.sdtText
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True  ' Mandatory
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
         End With
         Fields.Add(field)
         field = Fields.newField
@@ -126,14 +125,14 @@ Public Class GBRegister4Cat
             .Name = "RECORD_STATE"
             .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
             .Size = 1
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True ' Mandatory and editable during import
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         Fields.Add(field)
         field = Fields.newField
         With field
             .Name = "TS"
             .FType = SAFTypeLibNET.SAFDataType.sdtTimeStamp
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True  ' Mandatory
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safNoCopy) = True
         End With
         Fields.Add(field)
         field = Fields.newField
@@ -142,7 +141,7 @@ Public Class GBRegister4Cat
             .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
             .Size = 127
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True ' Updatable and mandatory
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         Fields.Add(field)
         field = Fields.newField
@@ -151,8 +150,8 @@ Public Class GBRegister4Cat
             .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
             .Size = 127
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True ' Updatable and mandatory
-            ' Keep in step with U_GBRegister4Cat_DXCODE in the special fields attribute.
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
+            ' Keep in step with U_GBRegister4Cat_DXCODE in the saoGroupings attribute.
             .IndexType = SAFTypeLibNET.IndexTypeEnum.indDunique   ' Unique
         End With
         Fields.Add(field)
@@ -162,8 +161,8 @@ Public Class GBRegister4Cat
             .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
             .Size = 127
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True ' Updatable and mandatory
-            ' Keep in step with U_GBRegister4Cat_CODE in the special fields attribute.
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
+            ' Keep in step with U_GBRegister4Cat_CODE in the saoGroupings attribute.
             .IndexType = SAFTypeLibNET.IndexTypeEnum.indDunique   ' Unique
         End With
         Fields.Add(field)
@@ -173,7 +172,7 @@ Public Class GBRegister4Cat
             .FType = SAFTypeLibNET.SAFDataType.sdtVarChar
             .Size = 127
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safSysDef) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True ' Updatable and mandatory
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.safReadOnly) = True
         End With
         Fields.Add(field)
         field = Fields.newField
@@ -182,7 +181,7 @@ Public Class GBRegister4Cat
             .FType = SAFTypeLibNET.SAFDataType.sdtObject
             .LinkObject = "GBREGISTER4CATREL"
             ' Adding the flags combines them only while each enum value is a distinct bit.
-            .LinkAttributes = CLng(SAFTypeLibNET.LinkAttributeEnum.safLinkToMember + SAFTypeLibNET.LinkAttributeEnum.safLinkedField + SAFTypeLibNET.LinkAttributeEnum.safLinkCascade) ' Updatable, mandatory, clustered and descending on cluster
+            .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.safLinkToMember + SAFTypeLibNET.LinkAttributeEnum.safLinkedField + SAFTypeLibNET.LinkAttributeEnum.safLinkCascade
             .LinkQuery = "IDGBREGISTER4CAT=<?>"
             ' Maps the child column IDGBREGISTER4CAT to this record's ID, which the <?> in
             ' LinkQuery refers to.
@@ -209,13 +208,11 @@ Public Class GBRegister4Cat
 
     ' ================================ ISAFObject_AddNew =================================
     Private Function ISAFObject_AddNew() As Boolean Implements SAFTypeLibNET.ISAFObject.AddNew
-        Dim lReply As Boolean = mData.AddNew
-        Return lReply
+        Return mData.AddNew
     End Function
 
     ' ================================ ISAFObject_Update =================================
     Private Function ISAFObject_Update() As Boolean Implements SAFTypeLibNET.ISAFObject.Update
-        Dim lReply As Boolean
         Dim lcUnique As String
 
         ' Check DXCode
@@ -236,13 +233,12 @@ Public Class GBRegister4Cat
             ' The pending edit is discarded, so the caller's changes are lost when a conflict is
             ' found.
             ISAFObject_CancelUpdate()
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoItemBlocked) = False  ' Force attribute Updating to False (because it is true after CancelUpdate for UI)
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoItemBlocked) = False  ' Force attribute saoItemBlocked to False (because it is true after CancelUpdate for UI)
             mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoErrorDescription) = lcUnique  ' This optional has to be used by client to show errors
             mErrorDescription = lcUnique
             Return False
         End If
-        lReply = mData.Update
-        Return lReply
+        Return mData.Update
     End Function
 
     ' ================================ ISAFObject_CancelUpdate =================================
@@ -335,7 +331,7 @@ Public Class GBRegister4Cat
                 ' If value is POD or string, use "let" semantics instead
                 ' This is for compatibility with VB VARIANT language
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    ' Object path - first set set readonly Off
+                    ' Object path - first set saoCrossObjectIndex On
                     mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                     ' Splits at the first dot only. For "Rel.Name", i = 4, so the field "Rel" must
                     ' hold an ISAFObject and "Name" is set on it. Any further dots are handled by
@@ -450,7 +446,7 @@ Public Class GBRegister4Cat
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoLocked
                     Return False
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.saoTransactionID
-                    Return 3013 ' CM_SEPARATOR = 1000L;  CM_NEW_RECORD = 1001L;  CM_MODIFY_RECORD = 1002L;  CM_CLONE_RECORD = 1004L;  CM_DELETE_RECORD = 1008L;  CM_EXIT = 1010L;  CM_DELETE_TABLE = 1108L;  CM_BACKUP_TABLE = 1109L;  CM_CHECK_TABLE = 1110L;  CM_OPEN_NEW_TABLE = 1112L;  CM_OPEN_CURRENT_TABLE = 1113L;  CM_RECALCULATE_SUMS = 1118L;  CM_DESIGNER_CHANGE_STRUCTURE = 1114L;  CM_DESIGNER_GENERATE_ANNOTATIONS = 1115L;  CM_DESIGNER_GENERATE_TRANSACTIONS = 1116L;  CM_DESIGNER_GENERATE_TRANSLATIONS = 1117L
+                    Return 3013
                 ' Every attribute not handled above comes from the shared data object.
                 Case Else
                     Return mData.Attributes(index)

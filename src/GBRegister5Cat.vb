@@ -19,7 +19,7 @@ Public Class GBRegister5Cat
     Private mData As Mellaria.SAF.SAFTypeLibNET.ISAFObject
     Private mParent As Mellaria.SAF.SAFTypeLibNET.ISAFObject
     ''' <summary>
-    ''' Set by IsValid and a failed Update. The ISAFObjectErrorDescription attribute reads it from
+    ''' Set by IsValid and a failed Update. The saoErrorDescription attribute reads it from
     ''' here instead of from mData.
     ''' </summary>
     Private mErrorDescription As String = ""
@@ -78,7 +78,6 @@ Public Class GBRegister5Cat
             End If
         End If
 
-        Dim mETName As String = name
         Execute = mData.Execute(name, params, 0)
     End Function
 
@@ -94,7 +93,7 @@ Public Class GBRegister5Cat
             .Attributes(ISAFFieldAttributeEnum.safSystem) = True
             .Attributes(ISAFFieldAttributeEnum.safNoCopy) = True
             ' The index types on ID, DXCODE and CODE must match the definitions returned for
-            ' ISAFObjectParams.
+            ' saoGroupings.
             .IndexType = IndexTypeEnum.indUnique
         End With
         mFields.Add(mField)
@@ -195,9 +194,7 @@ Public Class GBRegister5Cat
         Return mData.Init
     End Function
     Private Function AddNew() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.AddNew
-        Dim mRes As Boolean
-        mRes = mData.AddNew
-        Return mRes
+        Return mData.AddNew
     End Function
     Private Function Update() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Update
         'On Update we'll set DXCode.
@@ -228,9 +225,7 @@ Public Class GBRegister5Cat
             Exit Function
         End If
 
-        Dim mRes As Boolean
-        mRes = mData.Update
-        Return mRes
+        Return mData.Update
     End Function
     Private Function CancelUpdate() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.CancelUpdate
         Return mData.CancelUpdate
@@ -299,8 +294,8 @@ Public Class GBRegister5Cat
                 ' A dotted name such as "A.B" writes field "B" of the object held in field "A".
                 ' The split is at the first dot, so any further dots are passed on to the child.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    ' Auto-load is turned on so the linked object in the first segment can be
-                    ' fetched before it is written to.
+                    ' saoCrossObjectIndex is turned on before the linked object in the first segment
+                    ' is fetched and written to.
                     mData.let_Attributes(ISAFObjectAttributeEnum.saoCrossObjectIndex, True)
                     mPtr = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim pObject As Mellaria.SAF.SAFTypeLibNET.ISAFObject
@@ -409,7 +404,7 @@ Public Class GBRegister5Cat
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.saoModified
                     ' These attributes return fixed values and never read mData, whatever was set
-                    ' on it, including the auto-load flag set in the Field setter.
+                    ' on it, including the saoCrossObjectIndex flag set in the Field setter.
                     Return False
                 Case ISAFObjectAttributeEnum.saoLocked
                     Return False
