@@ -27,7 +27,7 @@ Public Class GBRegister1
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             ' The engine's own check runs first, and its error text is copied so that callers
-            ' reading ErrorDescription from this object get it.
+            ' reading saoErrorDescription from this object get it.
             If Not mData.IsValid Then
                 mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saoErrorDescription)
                 Return False
